@@ -6,7 +6,6 @@ using System.Globalization;
 using System.Web;
 using System.Web.UI;
 using Telerik.Reporting.Processing;
-using Telerik.Reporting.Rendering.Html;
 using Telerik.Reporting.Interfaces.Rendering;
 using Telerik.Reporting.Interfaces.Attributes;
 
@@ -25,6 +24,7 @@ namespace Telerik.Reporting.HtmlRendering
         /// </summary>
         bool IRenderingExtension.Render( Report report, Hashtable renderingContext, Hashtable deviceInfo, CreateStream createStreamCallback )
         {
+            report = ReportProcessor.Process( report );
             // The cast means the callback must return a MemoryStream for the page stream; any
             // other stream type throws here.
             MemoryStream stream = (MemoryStream)createStreamCallback( "HtmlPage", String.Empty, Encoding.UTF8, "text/html" );

@@ -4,13 +4,8 @@ using System.IO;
 using System.Runtime.InteropServices;
 using Telerik.Reporting.Drawing;
 using Telerik.Reporting.Processing;
-using Telerik.Reporting.HtmlRendering.Adapters;
-using Telerik.Reporting.Graphics.Direct2D;
 using Telerik.Reporting.Interfaces.Rendering;
 using Telerik.Reporting.Utilities;
-using Telerik.Reporting.Drawing.Rendering.GDI;
-using Telerik.Reporting.Rendering.Html;
-using Telerik.Reporting.Processing.Rendering.Html;
 using Drawing2D = System.Drawing.Drawing2D;
 using System.Web.UI;
 
@@ -43,9 +38,9 @@ namespace Telerik.Reporting.HtmlRendering
             style["overflow"] = "hidden";
             switch( pictureBoxItem.Sizing )
             {
-                // Normal mode leaves the box to the picture's own size; every other mode fixes the
+                // AutoSize mode leaves the box to the picture's own size; every other mode fixes the
                 // box to the item size.
-                case ImageSizeMode.Normal:
+                case ImageSizeMode.AutoSize:
                     style["float"] = "left";
                     style["height"] = "auto";
                     break;
@@ -91,7 +86,7 @@ namespace Telerik.Reporting.HtmlRendering
                     }
                     tempWriter.AddAttribute( HtmlTextWriterAttribute.Style, currentStyle );
                     break;
-                case ImageSizeMode.Normal:
+                case ImageSizeMode.AutoSize:
                     tempWriter.AddAttribute( HtmlTextWriterAttribute.Width, String.Format( "{0:d}px", imageWidth ) );
                     tempWriter.AddAttribute( HtmlTextWriterAttribute.Height, String.Format( "{0:d}px", imageHeight ) );
                     break;

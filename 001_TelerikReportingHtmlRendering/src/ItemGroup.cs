@@ -139,7 +139,7 @@ namespace Telerik.Reporting.HtmlRendering
             Unit neededHeight = Unit.Empty;
             switch( this.HeaderSection.GroupKeepTogether )
             {
-                case GroupKeepTogether.All:
+                case GroupKeepTogether.WholeGroup:
                     neededHeight = this.Height;
                     break;
                 case GroupKeepTogether.FirstDetail:
@@ -185,7 +185,7 @@ namespace Telerik.Reporting.HtmlRendering
                 ItemGroup group = this.groups[0];
                 switch( group.GroupKeepTogether )
                 {
-                    case GroupKeepTogether.All:
+                    case GroupKeepTogether.WholeGroup:
                         neededHeight += group.Height;
                         break;
                     case GroupKeepTogether.None:

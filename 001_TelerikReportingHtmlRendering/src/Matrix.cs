@@ -3,7 +3,6 @@ using System.Collections;
 using System.Drawing;
 using Telerik.Reporting.Drawing;
 using Telerik.Reporting.Processing;
-using Telerik.Reporting.HtmlRendering.Adapters;
 using Telerik.Reporting.Interfaces.Rendering;
 
 namespace Telerik.Reporting.HtmlRendering

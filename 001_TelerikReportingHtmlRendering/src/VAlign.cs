@@ -1,10 +1,11 @@
 namespace Telerik.Reporting.HtmlRendering
 {
 	/// <summary>
-	/// Values start at 1, so the default 0 is not a member.
+	/// None (0) writes no valign attribute; the other values start at 1.
 	/// </summary>
 	public enum VAlign
 	{
+		None = 0,
 		top = 1,
 		middle,
 		bottom,

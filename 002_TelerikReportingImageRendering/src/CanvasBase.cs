@@ -250,10 +250,10 @@ namespace Telerik.Reporting.ImageRendering
 						this.composition.Canvas.DrawImage(bitmap, destRect, srcRect);
 					}
 					break;
-				case ImageSizeMode.Fit:
+				case ImageSizeMode.StretchImage:
 					this.composition.Canvas.DrawImage(bitmap, destRect);
 					break;
-				case ImageSizeMode.Zoom:
+				case ImageSizeMode.ZoomImage:
 				{
 					// One ratio for both axes keeps the aspect ratio, then the image is centred.
 					// For example, a 200x100 frame with a 400x100 bitmap gives ratio 0.5, an image

@@ -427,7 +427,7 @@ namespace Telerik.Reporting.ImageRendering
 			int columnCount = 1;
 			float columnSpacing = 0f;
 
-			DetailSection detail = (DetailSection)report.Items.FindItem(typeof(DetailSection));
+			Telerik.Reporting.DetailSection detail = (Telerik.Reporting.DetailSection)report.Items.FindItem(typeof(Telerik.Reporting.DetailSection));
 			if (null != detail)
 			{
 				columnCount = detail.ColumnCount;
@@ -441,12 +441,12 @@ namespace Telerik.Reporting.ImageRendering
 		private void InitReportPage(Telerik.Reporting.Report report)
 		{
 			// A missing page header or footer leaves its height at 0.
-			PageSection section = (PageSection)report.Items.FindItem(typeof(PageHeaderSection));
+			Telerik.Reporting.PageSection section = (Telerik.Reporting.PageSection)report.Items.FindItem(typeof(PageHeaderSection));
 			if (null != section)
 			{
 				pageHeaderHeight = section.Height.FPixels;
 			}
-			section = (PageSection)report.Items.FindItem(typeof(PageFooterSection));
+			section = (Telerik.Reporting.PageSection)report.Items.FindItem(typeof(PageFooterSection));
 			if (null != section)
 			{
 				pageFooterHeight = section.Height.FPixels;

@@ -25,7 +25,7 @@ namespace Telerik.Reporting.ImageRendering
 
         #region Constructors and Destructor
 
-        internal CompositionPdf( Report report, System.Collections.Hashtable deviceInfo, CreateStream createStreamCallback)
+        internal CompositionPdf( Telerik.Reporting.Report report, System.Collections.Hashtable deviceInfo, CreateStream createStreamCallback)
 			: base (RendererFormat.PDF, report, deviceInfo, createStreamCallback)
 		{
 			this.canvas = new CanvasPdf(this);

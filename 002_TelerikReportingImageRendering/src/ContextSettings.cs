@@ -33,7 +33,7 @@ namespace Telerik.Reporting.ImageRendering
 				this.outputFormat = FormatEncoding.PDF;
 		}
 
-		internal void	InitReportPage(Report report, int columnCount, float columnSpacing)
+		internal void	InitReportPage(Telerik.Reporting.Report report, int columnCount, float columnSpacing)
 		{
 			PageSettings pageSettings = report.PageSettings;
 			SizeU pageSize = pageSettings.PaperSize;

@@ -2,6 +2,7 @@ using System;
 using System.Collections;
 using Telerik.Reporting.Interfaces;
 using Telerik.Reporting.Interfaces.Rendering;
+using Telerik.Reporting.Processing;
 
 namespace Telerik.Reporting.ImageRendering
 {
@@ -23,6 +24,7 @@ namespace Telerik.Reporting.ImageRendering
 		{
 			try
 			{
+				report = ReportProcessor.Process( report );
 				return RenderReport( report, deviceInfo, createStreamCallback );
 			}
 			catch( Exception )

@@ -26,9 +26,9 @@ namespace Telerik.Reporting.ImageRendering
 			}
 			System.Drawing.Image image =  SourcePictureBox.ImageData;
 
-			// Normal sizing shows the image at native size, so the item grows or shrinks to the
+			// AutoSize sizing shows the image at native size, so the item grows or shrinks to the
 			// image plus padding. ImageData is assumed to be non-null.
-			if( Telerik.Reporting.Drawing.ImageSizeMode.Normal == SourcePictureBox.Sizing ) 
+			if( Telerik.Reporting.Drawing.ImageSizeMode.AutoSize == SourcePictureBox.Sizing ) 
 			{
 				Measurements.AdjustWidthTo( Measurements.PadLeft + image.Width + Measurements.PadRight );
 				Measurements.AdjustHeightTo( Measurements.PadTop + image.Height + Measurements.PadBottom );

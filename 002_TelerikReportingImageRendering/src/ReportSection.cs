@@ -16,7 +16,7 @@ namespace Telerik.Reporting.ImageRendering
 		internal override bool ShouldPageBreakAtStart
 		{
 			// PageBreak is a flags value, so a section can break both before and after.
-			get { return ( Telerik.Reporting.PageBreak.Start & pageBreak ) != 0; }
+			get { return ( Telerik.Reporting.PageBreak.Before & pageBreak ) != 0; }
 		}
 
 		/// <summary>
@@ -24,7 +24,7 @@ namespace Telerik.Reporting.ImageRendering
 		/// </summary>
 		internal override bool ShouldPageBreakAtEnd
 		{
-			get { return ( Telerik.Reporting.PageBreak.End & pageBreak ) != 0; }
+			get { return ( Telerik.Reporting.PageBreak.After & pageBreak ) != 0; }
 		}
 
         internal ReportSection(ReportItemBase source, RenderingItem parent, CompositionBase composition)

@@ -1,7 +1,7 @@
 using System.IO;
 
-using Telerik.Reporting.ImageRendering.Pdf.SharpZipLib.Zip.Compression;
-using Telerik.Reporting.ImageRendering.Pdf.SharpZipLib.Zip.Compression.Streams;
+using ICSharpCode.SharpZipLib.Zip.Compression;
+using ICSharpCode.SharpZipLib.Zip.Compression.Streams;
 
 using Telerik.Reporting.ImageRendering.Pdf;
 
