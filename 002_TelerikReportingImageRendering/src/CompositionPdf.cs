@@ -127,7 +127,8 @@ namespace Telerik.Reporting.ImageRendering
             }
             else
             {
-                base.SendPhysicalPages(force);
+                // The measuring graphics is shared by all pages, so it is not disposed here.
+                this.pageSaved = true;
             }
         }
         #endregion

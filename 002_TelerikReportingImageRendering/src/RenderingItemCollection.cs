@@ -114,6 +114,8 @@ namespace Telerik.Reporting.ImageRendering
                 foreach (Telerik.Reporting.DetailSection detail in group.Details)
                 {
                     renderingItem = RenderingItemFactory.Create(detail, result, composition);
+                    result.FirstDetail = result.FirstDetail ?? renderingItem;
+                    result.LastDetail = renderingItem;
                     renderingItem.MoveDownTo(childTop);
                     childTop += renderingItem.Measurements.Height;
                     result.Items.AddItem(renderingItem, result, composition);

@@ -191,13 +191,14 @@ namespace Telerik.Reporting.Data
                     this.firstDataItem = current;
                 }
                 //A ADO.NET DataRow is the special case where we want the "real" properties to act as such
-                if (null != current && enumEltType.IsAssignableFrom(typeof(DataRow)))
+                if (null != current && typeof(DataRow).IsAssignableFrom(enumEltType))
                 {
                     DataRow row = current as DataRow;
                     foreach (DataColumn col in row.Table.Columns)
                     {
                         CreateColumn(col);
                     }
+                    hasData = true;
                     return;
                 }
 

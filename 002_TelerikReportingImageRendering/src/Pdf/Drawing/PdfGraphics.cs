@@ -195,7 +195,7 @@ namespace Telerik.Reporting.ImageRendering.Pdf.Drawing
             {
                 return false;
             }
-            this.content.AppendFormat("{0} {1} w ", ColorText(color), PdfPageDictionary.Format(pen.Width)).Append("RG ");
+            this.content.AppendFormat("{0} w {1} RG ", PdfPageDictionary.Format(pen.Width), ColorText(color));
             return true;
         }
 
