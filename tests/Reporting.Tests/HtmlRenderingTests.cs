@@ -1,11 +1,16 @@
+using System;
 using System.Collections;
+using System.Collections.Generic;
+using System.Drawing;
+using System.Drawing.Imaging;
 using System.IO;
 using System.Text;
 using Telerik.Reporting;
-using Telerik.Reporting.Drawing;
+using Telerik.Reporting.Data;
 using Telerik.Reporting.HtmlRendering;
 using Telerik.Reporting.Interfaces.Rendering;
 using Xunit;
+using static Reporting.Tests.TestReports;
 
 namespace Reporting.Tests
 {
@@ -14,30 +19,150 @@ namespace Reporting.Tests
         [Fact]
         public void ReportHeaderTextIsRenderedInsideTheReportTable()
         {
-            Report report = new Report();
-            ReportHeaderSection header = new ReportHeaderSection();
-            header.Size = new SizeU(new Unit(6, UnitType.Cm), new Unit(1, UnitType.Cm));
-            TextBox textBox = new TextBox();
-            textBox.Size = new SizeU(new Unit(4, UnitType.Cm), new Unit(1, UnitType.Cm));
-            textBox.Text = "Quarterly sales";
-            header.Items.Add(textBox);
-            report.Items.Add(header);
+            Report report = Report(1000, Section<ReportHeaderSection>(30, Text("Quarterly sales", 0, 0, 150, 30)));
 
-            Hashtable streams = new Hashtable();
-            CreateStream createStream = delegate(string name, string extension, Encoding encoding, string mimeType)
-            {
-                MemoryStream stream = new MemoryStream();
-                streams[name] = stream;
-                return stream;
-            };
-            IRenderingExtension html = new HtmlRenderingExtension();
+            string page = Render(new HtmlRenderingExtension(), report).Text(0);
 
-            Assert.True(html.Render(report, null, null, createStream));
-            string page = Encoding.UTF8.GetString(((MemoryStream)streams["HtmlPage"]).ToArray());
             int table = page.IndexOf("<table id='ReportTable'");
             Assert.True(table >= 0);
             Assert.True(page.IndexOf("Quarterly sales") > table);
             Assert.True(page.IndexOf("Quarterly sales") < page.LastIndexOf("</table>"));
+        }
+
+        internal static Image Picture()
+        {
+            using (Bitmap bitmap = new Bitmap(8, 6))
+            {
+                MemoryStream png = new MemoryStream();
+                bitmap.Save(png, ImageFormat.Png);
+                return Image.FromStream(png);
+            }
+        }
+
+        /// <summary>
+        /// Page header and footer of 20, a report header of 40 with a picture, a Region group whose
+        /// header repeats on every page and details of 40 for the five sales: two pages of 200.
+        /// </summary>
+        internal static Report SalesByRegion(double pageHeight)
+        {
+            PictureBox picture = new PictureBox();
+            picture.ImageData = Picture();
+            picture.Size = new Telerik.Reporting.Drawing.SizeU(Px(8), Px(6));
+            GroupHeaderSection regionHeader = Section<GroupHeaderSection>(20, Text("", 0, 0, 200, 20, "Region"));
+            regionHeader.PrintOnEveryPage = true;
+            Report report = Report(pageHeight,
+                Section<PageHeaderSection>(20, Text("Header", 0, 0, 200, 20)),
+                Section<PageFooterSection>(20, Text("Footer", 0, 0, 200, 20)),
+                Section<ReportHeaderSection>(40, picture),
+                regionHeader,
+                Section<DetailSection>(40, Text("", 0, 0, 200, 20, "City")));
+            Group region = new Group();
+            region.Grouping.Add(new GroupExpression("Region"));
+            region.Sorting.Add(new SortExpression("Region"));
+            region.GroupHeader = regionHeader;
+            report.Groups.Add(region);
+            report.DataSource = Sales();
+            return report;
+        }
+
+        private static int Count(string text, string part)
+        {
+            return text.Split(new[] { part }, StringSplitOptions.None).Length - 1;
+        }
+
+        [Fact]
+        public void HtmlRendersPagesWithRepeatedHeadersAndPictureStreams()
+        {
+            Rendered all = Render(new HtmlRenderingExtension(), SalesByRegion(200));
+            string page = all.Text(0);
+
+            Assert.Equal(new[] { "HtmlPage", all.Names[1] }, all.Names.ToArray());
+            Assert.Equal("image/png", all.MimeTypes[1]);
+            Assert.Equal(Picture().Width, Image.FromStream(all.Streams[1]).Width);
+            Assert.Contains("src=\"cid:" + all.Names[1] + "\"", page);
+            Assert.Equal(1, Count(page, "<hr/>"));
+            Assert.Equal(2, Count(page, "Header"));
+            Assert.Equal(2, Count(page, "Footer"));
+            Assert.Equal(2, Count(page, "West"));
+            Assert.Contains("var PageInfo = [, 2];", page);
+
+            Hashtable deviceInfo = new Hashtable();
+            deviceInfo["StartPage"] = "2";
+            deviceInfo["EndPage"] = 2;
+            Rendered second = Render(new HtmlRenderingExtension(), SalesByRegion(200), deviceInfo);
+            string secondPage = second.Text(0);
+
+            Assert.Single(second.Streams);
+            Assert.Contains("Seattle", secondPage);
+            Assert.DoesNotContain("Albany", secondPage);
+            Assert.DoesNotContain("<hr/>", secondPage);
+        }
+
+        [Fact]
+        public void PicturesOfAPageAreAddressedThroughTheBaseReportUrl()
+        {
+            Hashtable deviceInfo = new Hashtable();
+            deviceInfo["BaseReportUrl"] = "report.aspx?id=7";
+
+            Rendered rendered = Render(new HtmlRenderingExtension(), SalesByRegion(200), deviceInfo);
+
+            Assert.Contains("src=\"report.aspx?id=7&amp;StreamID=" + rendered.Names[1] + "\"", rendered.Text(0));
+        }
+
+        [Fact]
+        public void MhtmlPacksThePageAndItsPicturesIntoOneMultipartStream()
+        {
+            Rendered rendered = Render(new MHtmlRenderingExtension(), SalesByRegion(200));
+
+            Assert.Equal(new[] { "multipart/related" }, rendered.MimeTypes.ToArray());
+            string[] parts = Encoding.ASCII.GetString(rendered.Bytes(0)).Split(new[] { "------=_NextPart_F22EB6AF_=------" }, StringSplitOptions.None);
+            Assert.Equal(4, parts.Length);
+            string page = Encoding.UTF8.GetString(Body(parts[1]));
+            string pictureId = Header(parts[2], "Content-ID:");
+            Assert.Equal("HtmlPage", Header(parts[1], "Content-ID:"));
+            Assert.Contains("Content-Type: text/html", parts[1]);
+            Assert.Contains("Content-Type: image/png", parts[2]);
+            Assert.Contains("src=\"cid:" + pictureId + "\"", page);
+            Assert.Contains("Seattle", page);
+            Assert.Equal(8, Image.FromStream(new MemoryStream(Body(parts[2]))).Width);
+        }
+
+        private static string Header(string part, string name)
+        {
+            string[] lines = part.Replace("\r", "").Split('\n');
+            int index = Array.IndexOf(lines, name);
+            return lines[index + 1].Trim();
+        }
+
+        private static byte[] Body(string part)
+        {
+            string body = part.Replace("\r", "");
+            return Convert.FromBase64String(body.Substring(body.IndexOf("\n\n") + 2).Replace("\n", ""));
+        }
+
+        [Fact]
+        public void PageEventsGiveEachPageItsNumberAndCount()
+        {
+            Report report = SalesByRegion(170);
+            List<string> pages = new List<string>();
+            PageEventArgs current = null;
+            report.NewPage += delegate(object sender, PageEventArgs e)
+            {
+                current = e;
+                pages.Add(e.PageNumber + "/" + e.PageCount);
+            };
+            TextBox footer = (TextBox)report.Items.FindItem(typeof(PageFooterSection)).Items[0];
+            footer.PreRender += delegate(object sender, EventArgs e)
+            {
+                ((TextBox)sender).Text = "Page " + current.PageNumber + " of " + current.PageCount;
+            };
+
+            string[] rendered = Render(new HtmlRenderingExtension(), report).Text(0).Split(new[] { "<hr/>" }, StringSplitOptions.None);
+
+            Assert.Equal(new[] { "1/3", "2/3", "3/3" }, pages.ToArray());
+            Assert.Contains("Page 2 of 3", rendered[1]);
+            Assert.DoesNotContain("Page 2 of 3", rendered[0] + rendered[2]);
+            Assert.Equal("Footer", footer.Text);
         }
     }
 }
