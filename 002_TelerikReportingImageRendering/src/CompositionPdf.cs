@@ -127,8 +127,7 @@ namespace Telerik.Reporting.ImageRendering
             }
             else
             {
-                // The measuring graphics is shared by all pages, so it is not disposed here.
-                this.pageSaved = true;
+                base.SendPhysicalPages(force);
             }
         }
         #endregion
