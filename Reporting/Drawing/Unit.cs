@@ -27,16 +27,6 @@ namespace Telerik.Reporting.Drawing
             this.type = type;
         }
 
-        public double Value
-        {
-            get { return this.value; }
-        }
-
-        public UnitType Type
-        {
-            get { return this.type; }
-        }
-
         public float FPixels
         {
             get

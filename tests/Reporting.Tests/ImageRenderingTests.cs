@@ -98,6 +98,20 @@ namespace Reporting.Tests
         }
 
         [Fact]
+        public void GroupsKeepTheirHeaderWithTheFirstDetail()
+        {
+            GroupHeaderSection header = Section<GroupHeaderSection>(20, Text("", 0, 0, 100, 20, "Region"));
+            header.GroupKeepTogether = GroupKeepTogether.FirstDetail;
+            Report report = Cities(120, 40, Section<ReportHeaderSection>(70, Text("r", 0, 0, 100, 20)), header);
+            Group region = new Group();
+            region.Grouping.Add(new Telerik.Reporting.Data.GroupExpression("Region"));
+            region.GroupHeader = header;
+            report.Groups.Add(region);
+
+            Assert.StartsWith("r | East Boston Albany |", Pages(report));
+        }
+
+        [Fact]
         public void PageHeaderAndFooterFollowTheFirstAndLastPageFlags()
         {
             PageHeaderSection header = Section<PageHeaderSection>(20, Text("head", 0, 0, 100, 20));
