@@ -27,25 +27,21 @@ namespace Telerik.Reporting
         public Unit Left
         {
             get { return this.location.X; }
-            set { this.location.X = value; }
         }
 
         public Unit Top
         {
             get { return this.location.Y; }
-            set { this.location.Y = value; }
         }
 
         public Unit Width
         {
             get { return this.size.Width; }
-            set { this.size.Width = value; }
         }
 
         public Unit Height
         {
             get { return this.size.Height; }
-            set { this.size.Height = value; }
         }
 
         /// <summary>

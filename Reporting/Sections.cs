@@ -46,7 +46,6 @@ namespace Telerik.Reporting
         public Unit Height
         {
             get { return this.size.Height; }
-            set { this.size.Height = value; }
         }
     }
 

@@ -20,7 +20,6 @@ namespace Telerik.Reporting.Drawing
         public Unit Height
         {
             get { return this.height; }
-            set { this.height = value; }
         }
     }
 
@@ -38,13 +37,11 @@ namespace Telerik.Reporting.Drawing
         public Unit X
         {
             get { return this.x; }
-            set { this.x = value; }
         }
 
         public Unit Y
         {
             get { return this.y; }
-            set { this.y = value; }
         }
     }
 }
