@@ -55,23 +55,26 @@ namespace Telerik.Reporting.Processing
             GroupTable groupTable = new DataSetHelper(false).SelectGroupByInto("Group" + level, rows, GroupInfo.FromGroup(definition));
             string idColumnName = groupTable.IdColumnName;
 
+            // The rows of each group, by the group's ID, in the order the grouping sorted them.
+            Dictionary<object, DataTable> rowsById = new Dictionary<object, DataTable>();
+            foreach (DataRowView row in rows.DefaultView)
+            {
+                DataTable groupRows;
+                if (!rowsById.TryGetValue(row[idColumnName], out groupRows))
+                {
+                    groupRows = rows.Clone();
+                    rowsById.Add(row[idColumnName], groupRows);
+                }
+                groupRows.ImportRow(row.Row);
+            }
+
             List<Group> instances = new List<Group>();
             foreach (DataRow groupRow in groupTable.Rows)
             {
                 Group instance = new Group();
                 instance.GroupHeader = (GroupHeaderSection)Bind(definition.GroupHeader, groupRow);
                 instance.GroupFooter = (GroupFooterSection)Bind(definition.GroupFooter, groupRow);
-
-                // The rows of this group, in the order the grouping sorted them.
-                DataTable groupRows = rows.Clone();
-                foreach (DataRowView row in rows.DefaultView)
-                {
-                    if (row[idColumnName].Equals(groupRow[idColumnName]))
-                    {
-                        groupRows.ImportRow(row.Row);
-                    }
-                }
-
+                DataTable groupRows = rowsById[groupRow[idColumnName]];
                 if (level + 1 < levels.Count)
                 {
                     instance.SubGroups.AddRange(GroupRows(levels, level + 1, groupRows, detail));
