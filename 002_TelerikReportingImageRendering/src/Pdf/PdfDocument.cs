@@ -46,7 +46,7 @@ namespace Telerik.Reporting.ImageRendering.Pdf
             return "Im" + this.images.Count;
         }
 
-        private static readonly Encoding Latin1 = Encoding.GetEncoding(28591);
+        internal static readonly Encoding Latin1 = Encoding.GetEncoding(28591);
 
         /// <summary>
         /// Writes the document with its cross-reference table. Objects: 1 catalog, 2 page tree,

@@ -12,7 +12,6 @@ namespace Telerik.Reporting.ImageRendering.Pdf.Drawing
     internal class PdfGraphics
     {
         private static readonly Encoding WinAnsi = Encoding.GetEncoding(1252);
-        private static readonly Encoding Latin1 = Encoding.GetEncoding(28591);
         private static readonly Graphics Measure = Graphics.FromImage(new Bitmap(1, 1));
 
         private PdfPageDictionary page;
@@ -110,7 +109,7 @@ namespace Telerik.Reporting.ImageRendering.Pdf.Drawing
             {
                 float x = rect.Left + Offset(format.Alignment, rect.Width - Width(line, font));
                 this.content.AppendFormat("BT /{0} {1} Tf {2} Td (", fontName, PdfPageDictionary.Format(pdfFont.Size), Point(new PointF(x, y + ascent)));
-                this.content.Append(Escape(Latin1.GetString(WinAnsi.GetBytes(line)))).Append(") Tj ET\n");
+                this.content.Append(Escape(PdfDocument.Latin1.GetString(WinAnsi.GetBytes(line)))).Append(") Tj ET\n");
                 y += lineHeight;
             }
         }
