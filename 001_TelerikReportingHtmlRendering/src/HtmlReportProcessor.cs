@@ -424,7 +424,7 @@ namespace Telerik.Reporting.HtmlRendering
 
         /// <summary>
         /// The report footer goes through the usual break logic. The page header and footer on the
-        /// page it lands on then follow the "print on last page" flags.
+        /// last page then follow the "print on last page" flags, with or without a report footer.
         /// </summary>
         private void ProcessLastPage()
         {
@@ -434,12 +434,12 @@ namespace Telerik.Reporting.HtmlRendering
                 {
                     int remainingPageHeight = currentPage.AvailableHeight.Pixels;
                     AddSectionSafe(ReportFooter, ref remainingPageHeight);
-                    bool printHeader = null != PageHeader && PageHeader.PrintOnLastPage;
-                    bool printFooter = null != PageFooter && PageFooter.PrintOnLastPage;
-
-                    currentPage.PageFooter = printFooter ? PageFooter : null;
-                    currentPage.PageHeader = printHeader ? PageHeader : null;
                 }
+                bool printHeader = null != PageHeader && PageHeader.PrintOnLastPage;
+                bool printFooter = null != PageFooter && PageFooter.PrintOnLastPage;
+
+                currentPage.PageFooter = printFooter ? PageFooter : null;
+                currentPage.PageHeader = printHeader ? PageHeader : null;
             }
         }
 

@@ -1,5 +1,6 @@
 using System;
 using System.Drawing;
+using System.Globalization;
 using System.IO;
 using System.Runtime.InteropServices;
 using Telerik.Reporting.Drawing;
@@ -63,7 +64,7 @@ namespace Telerik.Reporting.HtmlRendering
                     // sides.
                     double x = (float)( width - imageWidth ) / 2;
                     double y = (float)( height - imageHeight ) / 2;
-                    string positionStyle = string.Format( "position:relative;left:{0}px;top:{1}px", x, y );
+                    string positionStyle = string.Format( CultureInfo.InvariantCulture, "position:relative;left:{0}px;top:{1}px", x, y );
                     tempWriter.AddAttribute( HtmlTextWriterAttribute.Style, positionStyle );
                     break;
                 case ImageSizeMode.StretchImage:
@@ -78,11 +79,11 @@ namespace Telerik.Reporting.HtmlRendering
                     // is (100 - 200*0.25)/2 = 25 px.
                     if( heightRatio > widthRatio )
                     {
-                        currentStyle += string.Format( "width:100%; top:{0}px", ( height - imageHeight * widthRatio ) / 2 );
+                        currentStyle += string.Format( CultureInfo.InvariantCulture, "width:100%; top:{0}px", ( height - imageHeight * widthRatio ) / 2 );
                     }
                     else
                     {
-                        currentStyle += string.Format( "height:100%; left:{0}px", ( width - imageWidth * heightRatio ) / 2 );
+                        currentStyle += string.Format( CultureInfo.InvariantCulture, "height:100%; left:{0}px", ( width - imageWidth * heightRatio ) / 2 );
                     }
                     tempWriter.AddAttribute( HtmlTextWriterAttribute.Style, currentStyle );
                     break;

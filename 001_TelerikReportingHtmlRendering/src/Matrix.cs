@@ -61,13 +61,14 @@ namespace Telerik.Reporting.HtmlRendering
                 int x = row.Cells.IndexOf( cell );
                 int nX = x; int nY = y;
                 int colSpan = 1; int rowSpan = 1;
-                // Counts the cells to the right that are hidden, meaning they lie under this item;
-                // the rowspan loop below counts downward in the same column.
-                while( ++nX < row.Cells.Count && !row.Cells[nX].Render )
+                // Counts the hidden cells to the right that lie within this item's width, so cells
+                // under another item are not taken; the rowspan loop below counts downward in the
+                // same column within its height.
+                while( ++nX < row.Cells.Count && !row.Cells[nX].Render && row.Cells[nX].Location.X < cell.Location.X + cell.ReportItem.Width.Pixels )
                 {
                     colSpan++;
                 }
-                while( ++nY < Rows.Count && !Rows[nY].Cells[x].Render )
+                while( ++nY < Rows.Count && !Rows[nY].Cells[x].Render && Rows[nY].Cells[x].Location.Y < cell.Location.Y + cell.ReportItem.Height.Pixels )
                 {
                     rowSpan++;
                 }
@@ -227,8 +228,14 @@ namespace Telerik.Reporting.HtmlRendering
                 {
                 }
             }
-            h.Add( section.Width.Pixels );
-            v.Add( section.Height.Pixels );
+            if( !h.Contains( section.Width.Pixels ) )
+            {
+                h.Add( section.Width.Pixels );
+            }
+            if( !v.Contains( section.Height.Pixels ) )
+            {
+                v.Add( section.Height.Pixels );
+            }
             hArray = new int[h.Count];
             vArray = new int[v.Count];
             int k = 0;

@@ -124,9 +124,8 @@ namespace Telerik.Reporting.HtmlRendering
 
 		public void EndDocument()
 		{
-			// The closing marker is written as a plain part boundary, without the trailing "--" of
-			// a MIME close delimiter.
-			WritePartBoundary();
+			// The MIME close delimiter is the part boundary followed by "--".
+			this.writer.WriteLine(string.Format("--{0}--", mHtmlBoundary));
             this.writer.Flush();
             // The writer is dropped without closing, so the underlying output stream stays open
             // for the caller.

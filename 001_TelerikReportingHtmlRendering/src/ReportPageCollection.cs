@@ -221,8 +221,7 @@ namespace Telerik.Reporting.HtmlRendering
         {
             writer.AddAttribute("type", "text/javascript");
             writer.RenderBeginTag(HtmlTextWriterTag.Script);
-            // Reads the field directly. It stays null unless Scripts was read at least once.
-            foreach (string script in this.scripts)
+            foreach (string script in this.Scripts)
             {
                 writer.WriteLine(script);
             }

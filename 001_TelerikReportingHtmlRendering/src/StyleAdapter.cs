@@ -158,8 +158,7 @@ namespace Telerik.Reporting.HtmlRendering
 			switch (wordWrap)
 			{
 				case WordWrap.normal:
-					// Normal wrap is written as "break-normal".
-					stylebuilder["word-wrap"] = "break-normal";
+					stylebuilder["word-wrap"] = "normal";
 					break;
 				case WordWrap.breakWord:
 					stylebuilder["word-wrap"] = "break-word";

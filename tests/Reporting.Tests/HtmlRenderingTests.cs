@@ -3,6 +3,7 @@ using System.Collections;
 using System.Collections.Generic;
 using System.Drawing;
 using System.Drawing.Imaging;
+using System.Globalization;
 using System.IO;
 using System.Text;
 using Telerik.Reporting;
@@ -96,6 +97,36 @@ namespace Reporting.Tests
             Assert.Contains("Seattle", secondPage);
             Assert.DoesNotContain("Albany", secondPage);
             Assert.DoesNotContain("<hr/>", secondPage);
+        }
+
+        [Fact]
+        public void PicturesAreCentredInvariantlyAndShrinkingTextKeepsItsStyleClass()
+        {
+            PictureBox picture = new PictureBox();
+            picture.ImageData = Picture();
+            picture.Sizing = Telerik.Reporting.Drawing.ImageSizeMode.CenterImage;
+            picture.Size = new Telerik.Reporting.Drawing.SizeU(Px(13), Px(11));
+            TextBox text = Text("Shrunk", 0, 20, 100, 20);
+            text.CanGrow = false;
+            text.CanShrink = true;
+            text.Style.Color = Color.Red;
+            CultureInfo culture = CultureInfo.CurrentCulture;
+            CultureInfo.CurrentCulture = new CultureInfo("de-DE");
+            string page;
+            try
+            {
+                page = Render(new HtmlRenderingExtension(), Report(100, Section<DetailSection>(40, picture, text))).Text(0);
+            }
+            finally
+            {
+                CultureInfo.CurrentCulture = culture;
+            }
+
+            Assert.Contains("left:2.5px;top:2.5px", page);
+            string innerClass = page.Substring(0, page.IndexOf("Shrunk"));
+            innerClass = innerClass.Substring(innerClass.LastIndexOf("class=\"") + 7);
+            innerClass = innerClass.Substring(0, innerClass.IndexOf('"'));
+            Assert.Matches("\\." + innerClass + " {[^}]*;color:red;", page);
         }
 
         [Fact]

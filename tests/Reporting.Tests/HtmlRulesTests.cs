@@ -95,6 +95,19 @@ namespace Reporting.Tests
                 Named<DetailSection>("a", 50), Named<DetailSection>("b", 50), Named<ReportFooterSection>("z", 10));
 
             Assert.Equal("a _ | ^ b z", Paginate(report));
+            report.Items.FindItem(typeof(ReportFooterSection)).Visible = false;
+            Assert.Equal("a _ | ^ b", Paginate(report));
+        }
+
+        [Fact]
+        public void APageWithoutScriptsRendersAnEmptyScriptBlock()
+        {
+            StringWriter output = new StringWriter();
+            HtmlPage page = new HtmlPage(new Telerik.Reporting.Drawing.PageSettings(), new Telerik.Reporting.Drawing.Style());
+
+            page.Render(new System.Web.UI.HtmlTextWriter(output), new HtmlRenderingContext(null, new Hashtable()));
+
+            Assert.Contains("<script type=\"text/javascript\">", output.ToString());
         }
 
         [Fact]
@@ -113,6 +126,15 @@ namespace Reporting.Tests
             Assert.Equal(2, bottom.Cells[1].Colspan);
             Assert.False(bottom.Cells[2].Render);
             Assert.Equal(new[] { 1, 1 }, new[] { top.Cells[2].Colspan, top.Cells[2].Rowspan });
+
+            ReportSectionBase beside = Section<DetailSection>(40, Text("tall", 100, 0, 100, 40),
+                Text("left", 0, 20, 100, 20), Text("top", 300, 0, 100, 20), Text("under", 200, 20, 200, 20));
+            beside.Width = Px(400);
+
+            Matrix besideMatrix = new Matrix(beside);
+
+            Assert.Equal(1, besideMatrix.Rows[1].Cells[0].Colspan);
+            Assert.Equal(1, besideMatrix.Rows[0].Cells[3].Rowspan);
         }
 
         private class Renderer : IReportItemRender
