@@ -57,11 +57,10 @@ namespace Telerik.Reporting.HtmlRendering
 						Overflow.hidden, 
 						WordWrap.breakWord, 
 						context.StyleManager);
-					// A CSS style string is passed where the other calls pass a class name.
-					string innerDivStyle = StyleAdapter.GetCssStyle(textBox.Style, -1, -1);
+					string innerDivClass = StyleAdapter.GetCssClass(textBox.Style, context.StyleManager);
 					
 					htmlWriter.OpenDiv(string.Empty, outerDivClass);								
-                    htmlWriter.OpenDiv(string.Empty, innerDivStyle);                
+                    htmlWriter.OpenDiv(string.Empty, innerDivClass);                
                     htmlWriter.Write(textBox.Text);
 					htmlWriter.CloseDiv();
 					htmlWriter.CloseDiv();
