@@ -165,10 +165,11 @@ namespace Telerik.Reporting.Data
                 {
                     enumEltType = pInfo.PropertyType;
                 }
-                // The first item is read only when no typed indexer is found. An empty List of a
-                // class type therefore still gets columns from that class and keeps
+                // The first item is read only when no typed indexer is found, or when the indexer
+                // gives DataRow rows, whose columns come from the first row's table. An empty List
+                // of a class type therefore still gets columns from that class and keeps
                 // hasAtLeastOneItem true.
-                if ((null == enumEltType) || (enumEltType == typeof(object)))
+                if ((null == enumEltType) || (enumEltType == typeof(object)) || typeof(DataRow).IsAssignableFrom(enumEltType))
                 {
                     IEnumerator tmpEnumerator = this.rawEnumerable.GetEnumerator();
                     if (tmpEnumerator.MoveNext())
@@ -395,9 +396,10 @@ namespace Telerik.Reporting.Data
 
         /// <summary>
         /// Yields the stored first item, then continues the partly consumed source enumerator. The
-        /// first MoveNext returns true without advancing when a first item is stored.
+        /// first MoveNext returns true without advancing when a first item is stored. Disposing it
+        /// disposes the source enumerator.
         /// </summary>
-        private sealed class AdvancedEnumerator : IEnumerator
+        private sealed class AdvancedEnumerator : IEnumerator, IDisposable
         {
             public AdvancedEnumerator(IEnumerator originalEnumerator, object firstDataItem)
             {
@@ -437,6 +439,14 @@ namespace Telerik.Reporting.Data
                 {
                     isFirstMove = true;
                     currentIsFirst = true;
+                }
+            }
+
+            public void Dispose()
+            {
+                if (originalEnumerator is IDisposable)
+                {
+                    ((IDisposable)originalEnumerator).Dispose();
                 }
             }
 

@@ -135,6 +135,8 @@ namespace Reporting.Tests
             Assert.Equal(new[] { "Region", "City", "Amount", "OriginalDataItem" }, Columns(rows));
             Assert.Equal(5, rows.Rows.Count);
             Assert.Same(sales.Rows[1], rows.Rows[1]["OriginalDataItem"]);
+            Assert.Equal(Columns(rows), Columns(new DataTableFromEnumerable(sales.Rows, false).GetDataTable()));
+            Assert.Equal(5, new DataTableFromEnumerable(new List<DataRow>(sales.Select()), false).GetDataTable().Rows.Count);
 
             DataTable values = new DataTableFromEnumerable(new ArrayList { 4, 5 }, false).GetDataTable();
             Assert.Equal(new[] { "Item", "OriginalDataItem" }, Columns(values));
