@@ -142,6 +142,11 @@ namespace Telerik.Reporting.HtmlRendering
         {
             string uniqueImageId = GenUniqueImageID();
             PictureBox pictureBoxItem = item as PictureBox;
+            // A picture box without an image writes nothing.
+            if( null == pictureBoxItem.ImageData )
+            {
+                return;
+            }
             SaveImageInStream( pictureBoxItem, context, uniqueImageId );
             InternalImageRender( context, pictureBoxItem, (string)context.DeviceInfo["BaseReportUrl"], uniqueImageId );
         }

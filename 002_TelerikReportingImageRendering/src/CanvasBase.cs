@@ -61,7 +61,10 @@ namespace Telerik.Reporting.ImageRendering
 			{
 				// The rectangle is applied as given, with no page offset, so it must already be in
 				// physical page coordinates. The Graphics must be set.
-				graphics.Clip = new Region(value);
+				using (Region clip = new Region(value))
+				{
+					graphics.Clip = clip;
+				}
 			}
 		}
 
@@ -240,13 +243,16 @@ namespace Telerik.Reporting.ImageRendering
 					{
 						// CenterImage takes the middle of a bitmap larger than the frame. For
 						// example, a 300 px wide bitmap in a 200 wide frame gives offset 50 and
-						// width 200. A smaller bitmap gives offset 0 and uses the whole bitmap as
-						// the source.
+						// width 200. A smaller bitmap gives offset 0, uses the whole bitmap as
+						// the source and is drawn unscaled in the middle of the frame.
 						float srcOffsetX = System.Math.Max(0, (bitmap.Width - destRect.Width) / 2);
 						float srcOffsetY = System.Math.Max(0, (bitmap.Height - destRect.Height) / 2);
 						RectangleF srcRect = new RectangleF( srcOffsetX, srcOffsetY,
 							System.Math.Min(bitmap.Width, destRect.Width),
 							System.Math.Min(bitmap.Height, destRect.Height));
+						destRect.X += (destRect.Width - srcRect.Width) / 2;
+						destRect.Y += (destRect.Height - srcRect.Height) / 2;
+						destRect.Size = srcRect.Size;
 						this.composition.Canvas.DrawImage(bitmap, destRect, srcRect);
 					}
 					break;

@@ -73,7 +73,6 @@ namespace Telerik.Reporting.ImageRendering
 			r.Width = (int)w;
 			r.Height = (int)h;
 			graphics.DrawImage(bitmap, r, 0, 0, w, h, GraphicsUnit.Pixel);
-			graphics.DrawRectangle(Pens.DarkBlue, r);
 		}
 	}
 }

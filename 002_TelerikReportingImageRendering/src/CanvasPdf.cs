@@ -103,7 +103,6 @@ namespace Telerik.Reporting.ImageRendering
 			destRect.Width = (int)w;
 			destRect.Height = (int)h;
 			compositionPdf.PdfGraphics.DrawImage(bitmap, destRect);
-			compositionPdf.PdfGraphics.DrawRectangle(Pens.DarkBlue, destRect);
 		}
 
 		/// <summary>

@@ -104,6 +104,12 @@ namespace Telerik.Reporting.ImageRendering
 			}
 			else
 			{
+			    // Disposing the page Graphics flushes pending drawing, which matters for
+			    // metafiles before the stream is finished; a blank page's Graphics is released too.
+			    if ( null != this.canvas.Graphics )
+			    {
+			        this.canvas.Graphics.Dispose();
+			    }
 			    if ( this.pageEmpty )
 			    {
 			        // A blank first TIFF page is dropped so that a later page becomes the first
@@ -113,12 +119,6 @@ namespace Telerik.Reporting.ImageRendering
 			            this.bitmapFirstPage.Dispose();
 			            this.bitmapFirstPage = null;
 			        }
-			    }
-			    else
-			    {
-			        // Disposing the page Graphics flushes pending drawing, which matters for
-			        // metafiles before the stream is finished.
-			        this.canvas.Graphics.Dispose();
 			    }
 			    this.canvas.Graphics = null;
 			    this.pageSaved	= true;
@@ -200,6 +200,10 @@ namespace Telerik.Reporting.ImageRendering
 			}
 			else
 			{
+				if ( null != this.bitmapCurrentPage )
+				{
+					this.bitmapCurrentPage.Dispose();
+				}
                 this.bitmapCurrentPage = newPageBitmap;
 			}
 
@@ -214,6 +218,10 @@ namespace Telerik.Reporting.ImageRendering
 		private void CreateMetafile(System.Drawing.Imaging.EmfType emfType)
 		{
 			IntPtr hdc = IntPtr.Zero;
+			if ( null != this.metafile )
+			{
+				this.metafile.Dispose();
+			}
 			try
 			{
 				hdc = this.bitsGraphics.GetHdc();
@@ -234,6 +242,7 @@ namespace Telerik.Reporting.ImageRendering
 			catch ( System.Exception ex )
 			{
 				Debug.WriteLine(ex);
+				throw;
 			}
 			finally
 			{
@@ -246,7 +255,6 @@ namespace Telerik.Reporting.ImageRendering
 				}
 			}
 
-			// If the metafile could not be built, it is still null here and FromImage throws.
 			this.canvas.Graphics = Graphics.FromImage(this.metafile);
 		}
 

@@ -22,6 +22,7 @@ namespace Telerik.Reporting.ImageRendering
 		private int						dpiX				= 96;
 		private int						dpiY				= 96;
 		private FormatEncoding			outputFormat		= FormatEncoding.TIFF;
+		private FormatEncoding			defaultOutputFormat	= FormatEncoding.TIFF;
 		private RectangleF				metafileBounds		= RectangleF.Empty;
 		private int						startPage			= 0;
 		private int						endPage				= 0;
@@ -30,7 +31,7 @@ namespace Telerik.Reporting.ImageRendering
 		{
 			// PDF renderers default to PDF output; all others default to TIFF.
 			if ( RendererFormat.PDF == rendererFormat )
-				this.outputFormat = FormatEncoding.PDF;
+				this.outputFormat = this.defaultOutputFormat = FormatEncoding.PDF;
 		}
 
 		internal void	InitReportPage(Telerik.Reporting.Report report, int columnCount, float columnSpacing)
@@ -165,8 +166,9 @@ namespace Telerik.Reporting.ImageRendering
 		private void SetDeviceInfo(Hashtable deviceInfo)
 		{
 			// Each setting falls back to its default when the key is missing or unreadable; a null
-			// table resets everything to the defaults.
-			this.outputFormat	= (FormatEncoding) this.GetEnum(deviceInfo, "OutputFormat", typeof(FormatEncoding), FormatEncoding.TIFF);
+			// table resets everything to the defaults. The output format defaults to the one the
+			// constructor chose for the renderer.
+			this.outputFormat	= (FormatEncoding) this.GetEnum(deviceInfo, "OutputFormat", typeof(FormatEncoding), this.defaultOutputFormat);
 			this.dpiX			= this.GetInt(deviceInfo, "DpiX", 96);
 			this.dpiY			= this.GetInt(deviceInfo, "DpiY", 96);
 			this.startPage		= this.GetInt(deviceInfo, "StartPage", 0);

@@ -27,8 +27,8 @@ namespace Telerik.Reporting.ImageRendering
 			System.Drawing.Image image =  SourcePictureBox.ImageData;
 
 			// AutoSize sizing shows the image at native size, so the item grows or shrinks to the
-			// image plus padding. ImageData is assumed to be non-null.
-			if( Telerik.Reporting.Drawing.ImageSizeMode.AutoSize == SourcePictureBox.Sizing ) 
+			// image plus padding. A box without an image keeps its size.
+			if( null != image && Telerik.Reporting.Drawing.ImageSizeMode.AutoSize == SourcePictureBox.Sizing ) 
 			{
 				Measurements.AdjustWidthTo( Measurements.PadLeft + image.Width + Measurements.PadRight );
 				Measurements.AdjustHeightTo( Measurements.PadTop + image.Height + Measurements.PadBottom );
@@ -42,7 +42,8 @@ namespace Telerik.Reporting.ImageRendering
 		{
 			base.Render(parentClipBorder);
 
-			composition.Canvas.DrawImage( SourcePictureBox.ImageData, Measurements.ClientRectangle, SourcePictureBox.Sizing );
+			if( null != SourcePictureBox.ImageData )
+				composition.Canvas.DrawImage( SourcePictureBox.ImageData, Measurements.ClientRectangle, SourcePictureBox.Sizing );
 
 			return;
 		}

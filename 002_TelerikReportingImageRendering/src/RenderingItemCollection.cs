@@ -124,8 +124,8 @@ namespace Telerik.Reporting.ImageRendering
             if (null != group.GroupFooter)
             {
                 renderingItem = RenderingItemFactory.Create(group.GroupFooter, result, composition);
-                result.Items.AddItem(renderingItem, result, composition);
                 renderingItem.MoveDownTo(childTop);
+                result.Items.AddItem(renderingItem, result, composition);
                 childTop += renderingItem.Measurements.Height;
                 result.Footer = (GroupSection)renderingItem;
             }

@@ -457,7 +457,7 @@ namespace Telerik.Reporting.ImageRendering
                     }
                     // only add items that start a little bit to the right of the beginning of the other(bool.Left)
                     // only respect items that have 'something' to print. ie newLine is in the middle
-                    if (boundaryRight <= measurementRight.Left && measurementRight.Width > 0)
+                    if (boundaryRight <= measurementRight.Left && measurementLeft.Width > 0)
                     {
                         if (null == renderingItemRight.RenderingItemsLeft)
                         {

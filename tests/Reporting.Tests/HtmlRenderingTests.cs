@@ -110,12 +110,14 @@ namespace Reporting.Tests
             text.CanGrow = false;
             text.CanShrink = true;
             text.Style.Color = Color.Red;
+            PictureBox empty = new PictureBox();
+            empty.Location = new Telerik.Reporting.Drawing.PointU(Px(200), Px(0));
             CultureInfo culture = CultureInfo.CurrentCulture;
             CultureInfo.CurrentCulture = new CultureInfo("de-DE");
             string page;
             try
             {
-                page = Render(new HtmlRenderingExtension(), Report(100, Section<DetailSection>(40, picture, text))).Text(0);
+                page = Render(new HtmlRenderingExtension(), Report(100, Section<DetailSection>(40, picture, text, empty))).Text(0);
             }
             finally
             {

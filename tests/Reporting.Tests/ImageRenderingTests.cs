@@ -123,6 +123,57 @@ namespace Reporting.Tests
         }
 
         [Fact]
+        public void GroupFootersBreakBeforeThemselves()
+        {
+            GroupHeaderSection header = Section<GroupHeaderSection>(20, Text("", 0, 0, 100, 20, "Region"));
+            GroupFooterSection footer = Section<GroupFooterSection>(20, Text("end", 0, 0, 100, 20));
+            footer.PageBreak = PageBreak.Before;
+            Report report = Cities(300, 20, header, footer);
+            Group region = new Group();
+            region.Grouping.Add(new Telerik.Reporting.Data.GroupExpression("Region"));
+            region.GroupHeader = header;
+            region.GroupFooter = footer;
+            report.Groups.Add(region);
+
+            Assert.StartsWith("East Boston Albany | end West", Pages(report));
+        }
+
+        private static Bitmap Filled(Color color, int width, int height)
+        {
+            Bitmap bitmap = new Bitmap(width, height);
+            using (Graphics graphics = Graphics.FromImage(bitmap))
+            {
+                graphics.Clear(color);
+            }
+            return bitmap;
+        }
+
+        [Fact]
+        public void PicturesAreDrawnByTheirSizingWithoutAFrame()
+        {
+            Telerik.Reporting.PictureBox actual = new Telerik.Reporting.PictureBox();
+            actual.ImageData = Filled(Color.White, 8, 6);
+            actual.Location = new PointU(Px(10), Px(10));
+            actual.Size = new SizeU(Px(20), Px(20));
+            Telerik.Reporting.PictureBox centred = new Telerik.Reporting.PictureBox();
+            centred.ImageData = Filled(Color.Red, 8, 6);
+            centred.Sizing = ImageSizeMode.CenterImage;
+            centred.Location = new PointU(Px(50), Px(10));
+            centred.Size = new SizeU(Px(20), Px(20));
+            Telerik.Reporting.PictureBox empty = new Telerik.Reporting.PictureBox();
+            empty.Location = new PointU(Px(100), Px(10));
+            Report report = Report(100, Section<ReportHeaderSection>(40, actual, centred, empty));
+
+            Rendered rendered = Render(new ImageReport(), report, Png());
+
+            Assert.True(rendered.Result);
+            Bitmap page = new Bitmap(rendered.Streams[0]);
+            Assert.Equal(Color.White.ToArgb(), page.GetPixel(11, 11).ToArgb());
+            Assert.Equal(Color.White.ToArgb(), page.GetPixel(51, 11).ToArgb());
+            Assert.Equal(Color.Red.ToArgb(), page.GetPixel(60, 20).ToArgb());
+        }
+
+        [Fact]
         public void GrowingTextPushesTheItemsBelowIt()
         {
             TextBox note = Text("one two three four five six seven eight nine ten", 0, 0, 60, 20);
@@ -177,6 +228,10 @@ namespace Reporting.Tests
             deviceInfo["OutputFormat"] = 5;
             settings.DeviceInfo = deviceInfo;
             Assert.Equal(FormatEncoding.TIFF, settings.OutputFormat);
+
+            ContextSettings pdf = new ContextSettings(RendererFormat.PDF);
+            pdf.DeviceInfo = new Hashtable { { "DpiX", 150 } };
+            Assert.Equal(FormatEncoding.PDF, pdf.OutputFormat);
         }
     }
 }

@@ -51,6 +51,13 @@ namespace Reporting.Tests
             Array.Copy(bytes, image.Index + image.Length, data, 0, data.Length);
             Assert.Equal(8 * 6 * 3, new FlateDecode().Decode(data, null).Length);
             Assert.Equal("8 6", image.Groups[1].Value + " " + image.Groups[2].Value);
+            Assert.DoesNotContain(" re S", pdf);
+        }
+
+        [Fact]
+        public void HexStreamsDecodeDigitsOfEitherCase()
+        {
+            Assert.Equal(new byte[] { 0x4A, 0xBF }, new ASCIIHexDecode().Decode(Encoding.ASCII.GetBytes("4a bF"), null));
         }
 
         private static string Draw(Action<PdfGraphics> draw)

@@ -48,11 +48,13 @@ namespace Telerik.Reporting.ImageRendering.Pdf.Filters
 			// if number of bytes is odd - need to patch
 			if ((count % 2) == 1)
 			{
-				// Grows the buffer by one so the pairwise loop below never reads past the end.
+				// Grows the buffer by one '0' digit so the pairwise loop below never reads past the
+				// end and the last digit stays the high nibble.
 				count++;
 				byte[] data2 = data;
 				data = new byte[count];
 				data2.CopyTo(data, 0);
+				data[count - 1] = (byte)'0';
 			}
 
 			// Two digits make one byte, so 7 digits padded to 8 give 4 bytes.
@@ -62,8 +64,8 @@ namespace Telerik.Reporting.ImageRendering.Pdf.Filters
 
 			for (int i = 0, input = 0; i < count; i++)
 			{
-				byte input1 = data[input++];
-				byte input2 = data[input++];
+				byte input1 = (byte)char.ToUpperInvariant((char)data[input++]);
+				byte input2 = (byte)char.ToUpperInvariant((char)data[input++]);
 
 				pRetValue[i] = (byte)((input1 > '9' ? input1 - '7' : input1 - '0') * 0x10 +
 									  (input2 > '9' ? input2 - '7' : input2 - '0'));

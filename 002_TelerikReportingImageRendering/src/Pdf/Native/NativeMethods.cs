@@ -17,6 +17,9 @@ namespace Telerik.Reporting.ImageRendering.Pdf.Native
         [DllImport("gdi32.dll")]
         internal static extern IntPtr SelectObject(IntPtr hdc, IntPtr hgdiobj);
 
+        [DllImport("gdi32.dll")]
+        internal static extern bool DeleteObject(IntPtr hObject);
+
         [DllImport("gdi32.dll", SetLastError = true)]
         internal static extern int GetFontData(IntPtr hdc, uint table, uint offset, byte[] buffer, int length);
     }

@@ -40,14 +40,17 @@ namespace Telerik.Reporting.ImageRendering.Pdf.Fonts.TrueType
 			TrueTypeDescriptor desc = null;
 			FontDescriptorInfo key = new FontDescriptorInfo(font);
 
-			if (hash.ContainsKey(key))
+			lock (hash)
 			{
-				desc = hash[key];
-			}
-			else
-			{
-				desc = new TrueTypeDescriptor(font);
-				hash.Add(key, desc);
+				if (hash.ContainsKey(key))
+				{
+					desc = hash[key];
+				}
+				else
+				{
+					desc = new TrueTypeDescriptor(font);
+					hash.Add(key, desc);
+				}
 			}
 			
 			return desc;

@@ -44,6 +44,7 @@ namespace Telerik.Reporting.ImageRendering.Pdf.Fonts.TrueType
 			// Restores the previously selected font before the DC is released.
 			NativeMethods.SelectObject(hdc, hFontOld);
 			NativeMethods.ReleaseDC(IntPtr.Zero, hdc);
+			NativeMethods.DeleteObject(hFont);
 
 			LoadTables();
 		}
