@@ -30,14 +30,14 @@ namespace Telerik.Reporting.Data
         /// <summary>
         /// An empty or unknown name yields null, which callers treat as "no aggregate".
         /// </summary>
-        private static IAggregateFunction FindAggregateFunctions( string name )
+        private static IAggregateFunction FindAggregateFunction( string name )
         {
             return aggregateFunctions[ name ] as IAggregateFunction;
         }
 
-        private static bool ContainsAggregateFunctions( string name )
+        private static bool ContainsAggregateFunction( string name )
         {
-            return ( null != FindAggregateFunctions( name ) );
+            return ( null != FindAggregateFunction( name ) );
         }
 
         #endregion
@@ -102,8 +102,7 @@ namespace Telerik.Reporting.Data
                 }
                 Type destColumnType = null;
                 string destColumnExpression = null;
-                IAggregateFunction aggregateFunction = null;
-                aggregateFunction = FindAggregateFunctions(fieldInfo.Aggregate);
+                IAggregateFunction aggregateFunction = FindAggregateFunction(fieldInfo.Aggregate);
                 if (null != aggregateFunction)
                 {
                     if (null != aggregateFunction.ReturnType)
@@ -148,7 +147,7 @@ namespace Telerik.Reporting.Data
         /// </summary>
         private static string GetIdColumnName(DataTable dataTable)
         {
-            return string.Format("{0}_ID", dataTable.TableName); ;
+            return string.Format("{0}_ID", dataTable.TableName);
         }
 
         private void InsertGroupByInto(DataTable destTable, DataTable sourceTable, FieldInfoCollection fieldList, FieldInfoCollection groupByList, FieldInfoCollection sortList)
@@ -229,10 +228,8 @@ namespace Telerik.Reporting.Data
             {
                 string columnName = fieldInfo.FieldName;
                 string columnAlias = fieldInfo.FieldAlias;
-                string aggregate = ("" + fieldInfo.Aggregate).ToLower();
 
-                IAggregateFunction aggregateFunction = null;
-                aggregateFunction = FindAggregateFunctions(fieldInfo.Aggregate);
+                IAggregateFunction aggregateFunction = FindAggregateFunction(fieldInfo.Aggregate);
 
                 if (null != aggregateFunction)
                 {

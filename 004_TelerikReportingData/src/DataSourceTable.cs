@@ -21,8 +21,7 @@ namespace Telerik.Reporting.Data
         {
             get
             {
-                string result = string.Format("{0}_ID", TableName);
-                return result;
+                return string.Format("{0}_ID", TableName);
             }
         }
 

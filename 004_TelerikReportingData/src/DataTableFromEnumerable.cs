@@ -141,12 +141,10 @@ namespace Telerik.Reporting.Data
         {
             bool hasAtLeastOneItem = true;
 
-            PropertyDescriptorCollection descriptorCollection = null;
-            descriptorCollection = GetItemProperties(rawEnumerable);
+            PropertyDescriptorCollection descriptorCollection = GetItemProperties(rawEnumerable);
 
-            // This local shadows the field. The field itself is assigned together with the saved
-            // enumerator.
-            object firstDataItem = null;
+            // The field firstDataItem is assigned together with the saved enumerator.
+            object firstItem = null;
             //We don't have an ITypedList interface, we check for IEnumerator.Current.GetType()
             if (null == descriptorCollection)
             {
@@ -222,7 +220,7 @@ namespace Telerik.Reporting.Data
                     }
                 }
 
-                firstDataItem = current;
+                firstItem = current;
             }
 
             if (null != descriptorCollection && descriptorCollection.Count > 0)
@@ -233,7 +231,7 @@ namespace Telerik.Reporting.Data
                 }
             }
 
-            FinishedParsingProperties(firstDataItem);
+            FinishedParsingProperties(firstItem);
 
             hasData = true;
 
