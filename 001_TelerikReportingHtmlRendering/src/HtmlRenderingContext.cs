@@ -7,7 +7,7 @@ namespace Telerik.Reporting.HtmlRendering
 {
     internal class HtmlRenderingContext : RenderingContext
     {
-        public HtmlWriter htmlWriter;
+        private HtmlWriter htmlWriter;
         public HtmlWriter HtmlWriter
         {
             get

@@ -98,18 +98,18 @@ namespace Telerik.Reporting.HtmlRendering
         /// </summary>
         private static int GetInt( Hashtable deviceInfo, string key, int defaultValue )
         {
-            object temp;
+            object value;
             if( null != deviceInfo )
             {
-                temp = deviceInfo[key];
-                if( temp is int )
+                value = deviceInfo[key];
+                if( value is int )
                 {
-                    return (int)temp;
+                    return (int)value;
                 }
-                if( temp is string )
+                if( value is string )
                 {
                     int result;
-                    if( Int32.TryParse( (string)temp, out result ) )
+                    if( Int32.TryParse( (string)value, out result ) )
                     {
                         return result;
                     }

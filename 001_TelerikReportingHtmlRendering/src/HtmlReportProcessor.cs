@@ -47,9 +47,9 @@ namespace Telerik.Reporting.HtmlRendering
 
         #region Constructors
         
-        public HtmlReportProcessor(Report reportFixture, HtmlRenderingContext htmlContext)
+        public HtmlReportProcessor(Report report, HtmlRenderingContext htmlContext)
         {
-            this.report = reportFixture;
+            this.report = report;
             this.renderingContext = (Hashtable)htmlContext.DeviceInfo[Keys.RenderingContext];
         }
         
@@ -91,9 +91,9 @@ namespace Telerik.Reporting.HtmlRendering
         /// </summary>
         private void AddFooterSections()
         {
-            for (int nIndex = this.parentGroups.Count; nIndex > 0; nIndex--)
+            for (int index = this.parentGroups.Count; index > 0; index--)
             {
-                ItemGroup itemGroup = this.parentGroups[nIndex - 1];
+                ItemGroup itemGroup = this.parentGroups[index - 1];
                 if (null != itemGroup.FooterSection && itemGroup.FooterSection.PrintOnEveryPage)
                 {
                     if (itemGroup.HasAtLeastOneItemRendered)
@@ -143,14 +143,14 @@ namespace Telerik.Reporting.HtmlRendering
         private ItemGroup CreateItemGroupsRecursive(Group reportGroup)
         {
             ItemGroup itemGroup = new ItemGroup();
-            itemGroup.HeaderSection = (GroupHeaderSection)reportGroup.GroupHeader;
-            itemGroup.FooterSection = (GroupFooterSection)reportGroup.GroupFooter;
+            itemGroup.HeaderSection = reportGroup.GroupHeader;
+            itemGroup.FooterSection = reportGroup.GroupFooter;
             
             if (reportGroup.SubGroups.Count > 0)
             {
-                foreach (Group groups in reportGroup.SubGroups)
+                foreach (Group subGroup in reportGroup.SubGroups)
                 {
-                    itemGroup.Add(CreateItemGroupsRecursive(groups));
+                    itemGroup.Add(CreateItemGroupsRecursive(subGroup));
                 }
             }
             else
@@ -177,7 +177,7 @@ namespace Telerik.Reporting.HtmlRendering
         }
         #endregion // Item Grouping
 
-        #region Proccess Sections
+        #region Process Sections
 
         PageHeaderSection PageHeader
         {
@@ -335,9 +335,7 @@ namespace Telerik.Reporting.HtmlRendering
         {
             // Asks the group whether it fits in the space left. If not, the group starts on a
             // fresh page so its header is not left alone.
-            bool needsNewPage = groupToRender.NeedsNewPage(remainingPageHeight);
-
-            if (needsNewPage)
+            if (groupToRender.NeedsNewPage(remainingPageHeight))
             {
                 this.NewPage();
             }
@@ -478,7 +476,7 @@ namespace Telerik.Reporting.HtmlRendering
             this.ProcessLastPage();
         }
 
-        #endregion // Proccess Sections
+        #endregion // Process Sections
 
         #endregion // Methods
 

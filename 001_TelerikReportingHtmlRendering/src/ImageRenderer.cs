@@ -68,11 +68,11 @@ namespace Telerik.Reporting.HtmlRendering
                     tempWriter.AddAttribute( HtmlTextWriterAttribute.Style, positionStyle );
                     break;
                 case ImageSizeMode.StretchImage:
-                    tempWriter.AddAttribute( HtmlTextWriterAttribute.Style, string.Format( "width:100%; height:100%" ) );
+                    tempWriter.AddAttribute( HtmlTextWriterAttribute.Style, "width:100%; height:100%" );
                     break;
                 case ImageSizeMode.ZoomImage:
-                    double heightRatio = (double)height / (double)imageHeight;
-                    double widthRatio = (double)width / (double)imageWidth;
+                    double heightRatio = (double)height / imageHeight;
+                    double widthRatio = (double)width / imageWidth;
                     string currentStyle = "position:relative;";
                     // The smaller ratio bounds the picture. For a 100x50 box and a 200x200 picture
                     // the width ratio is 0.5 and the height ratio 0.25, so height is 100% and left
@@ -95,7 +95,7 @@ namespace Telerik.Reporting.HtmlRendering
 
             // With a base URL the picture is served by the report URL plus the stream id; without
             // it, a cid: reference is used for a mail-embedded part.
-            string imgTagSrc = ( baseReportUrl != null ) ? baseReportUrl + "&StreamID=" + uniqueImageID.ToString() : "cid:" + uniqueImageID;
+            string imgTagSrc = ( baseReportUrl != null ) ? baseReportUrl + "&StreamID=" + uniqueImageID : "cid:" + uniqueImageID;
             tempWriter.AddAttribute( HtmlTextWriterAttribute.Alt, "Image" );
             tempWriter.AddAttribute( HtmlTextWriterAttribute.Src, imgTagSrc );
             tempWriter.Indent = 0;

@@ -135,7 +135,6 @@ namespace Telerik.Reporting.HtmlRendering
             {
                 return false;
             }
-            bool needsNewPage = false;
             Unit neededHeight = Unit.Empty;
             switch( this.HeaderSection.GroupKeepTogether )
             {
@@ -149,8 +148,7 @@ namespace Telerik.Reporting.HtmlRendering
                     neededHeight = this.headerSection.Height;
                     break;
             }
-            needsNewPage = ( neededHeight.Pixels > remainingPageHeight );
-            return needsNewPage;
+            return neededHeight.Pixels > remainingPageHeight;
         }
 
         protected bool HasPageBreak

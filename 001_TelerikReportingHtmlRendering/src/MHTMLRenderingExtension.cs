@@ -12,7 +12,7 @@ using Telerik.Reporting.Interfaces.Attributes;
 namespace Telerik.Reporting.HtmlRendering
 {
 	/// <summary>
-	/// Rendering extension class producing a MHTML stream fixture for the specified report
+	/// Rendering extension class producing a MHTML stream for the specified report
 	/// </summary>
 	/// <seealso cref="T:Telerik.Reporting.HtmlRendering.HtmlRenderingExtension"/>
 	[ExtensionName("MHTML")]
@@ -39,11 +39,11 @@ namespace Telerik.Reporting.HtmlRendering
 
 			using (MHtmlStreamManager streamManager = new MHtmlStreamManager())
 			{
-				IRenderingExtension renderingExntension = new HtmlRenderingExtension();
+				IRenderingExtension renderingExtension = new HtmlRenderingExtension();
 				// The HTML renderer writes each page and image into in-memory streams; they are
 				// packed only after it reports success.
 				success = 
-                    renderingExntension.Render(
+                    renderingExtension.Render(
                         report,
                         null,
                         deviceInfo,

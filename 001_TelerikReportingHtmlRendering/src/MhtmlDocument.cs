@@ -12,9 +12,9 @@ namespace Telerik.Reporting.HtmlRendering
 		Report report;
 		HtmlRenderingContext htmlRenderingContext;
 
-		public MhtmlDocument(Report reportFixture, HtmlRenderingContext renderingContext)
+		public MhtmlDocument(Report report, HtmlRenderingContext renderingContext)
 		{
-			this.report = reportFixture;
+			this.report = report;
 			this.htmlRenderingContext = renderingContext;
 		}
 

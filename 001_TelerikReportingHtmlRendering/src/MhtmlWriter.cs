@@ -57,7 +57,7 @@ namespace Telerik.Reporting.HtmlRendering
 			if (!string.IsNullOrEmpty(value))
 			{
 				this.writer.WriteLine(";");
-				this.writer.Write(Convert.ToChar(9) + string.Format("{0}=\"{1}\"", param, value));
+				this.writer.Write("\t" + string.Format("{0}=\"{1}\"", param, value));
 				if (isLastParam)
 				{
 					this.writer.WriteLine(string.Empty);
@@ -80,8 +80,8 @@ namespace Telerik.Reporting.HtmlRendering
 			this.writer.WriteLine("Date: " + DateTime.Now.ToString("ddd, dd MMM yyyy HH:mm:ss zzz"));
 			this.writer.WriteLine("MIME-Version: 1.0");
 			this.writer.WriteLine("Content-Type: multipart/related;");
-			this.writer.WriteLine(Convert.ToChar(9) + "type=\"text/html\";");
-			this.writer.WriteLine(Convert.ToChar(9) + "Boundary=\"" + mHtmlBoundary + "\"");
+			this.writer.WriteLine("\t" + "type=\"text/html\";");
+			this.writer.WriteLine("\t" + "Boundary=\"" + mHtmlBoundary + "\"");
 			this.writer.WriteLine("X-MimeOLE: Produced by " + string.Format("{0} {1}", "telerik report engine", Assembly.GetExecutingAssembly().GetName().Version.ToString()));
 			this.writer.WriteLine(string.Empty);
 			this.writer.WriteLine("This is a multi-part message in MIME format.");
@@ -95,7 +95,7 @@ namespace Telerik.Reporting.HtmlRendering
 			if (IsValidName(stream.Name))
 			{
 				this.writer.WriteLine("Content-ID:");
-				this.writer.WriteLine(Convert.ToChar(9) + string.Format("{0}", stream.Name));
+				this.writer.WriteLine("\t" + stream.Name);
 			}
 
 			this.writer.Write("Content-Disposition: inline");

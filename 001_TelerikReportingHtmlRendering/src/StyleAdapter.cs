@@ -16,9 +16,7 @@ namespace Telerik.Reporting.HtmlRendering
 		/// <returns>Returns a CSS class</returns>
 		static public string GetCssClass(Style style, StyleManager styleManager)
 		{
-			string cssStyle = StyleAdapter.GetCssStyle(style);
-			string cssClass = styleManager.GetClassName(cssStyle);
-			return cssClass;
+			return styleManager.GetClassName(StyleAdapter.GetCssStyle(style));
 		}
 
 		/// <summary>
@@ -40,9 +38,7 @@ namespace Telerik.Reporting.HtmlRendering
 		/// <returns>Returns a CSS class</returns>
 		static public string GetCssClass(int width, int height, StyleManager styleManager)
 		{
-			string cssStyle = StyleAdapter.GetCssStyle(width, height);
-			string cssClass = styleManager.GetClassName(cssStyle);
-			return cssClass;
+			return styleManager.GetClassName(StyleAdapter.GetCssStyle(width, height));
 		}
 
 		/// <summary>
@@ -66,9 +62,7 @@ namespace Telerik.Reporting.HtmlRendering
 		/// <returns>Returns a CSS class</returns>
 		static public string GetCssClass(Style style, int width, int height, StyleManager styleManager)
 		{
-			string cssStyle = StyleAdapter.GetCssStyle(style, width, height);
-			string cssClass = styleManager.GetClassName(cssStyle);
-			return cssClass;
+			return styleManager.GetClassName(StyleAdapter.GetCssStyle(style, width, height));
 		}
 
 		/// <summary>
@@ -97,9 +91,7 @@ namespace Telerik.Reporting.HtmlRendering
 		/// <returns>Returns a CSS class</returns>
 		static public string GetCssClass(Style style, int width, int height, Overflow overflow, WordWrap wordWrap, StyleManager styleManager)
 		{
-			string cssStyle = StyleAdapter.GetCssStyle(style, width, height, overflow, wordWrap);
-			string cssClass = styleManager.GetClassName(cssStyle);
-			return cssClass;
+			return styleManager.GetClassName(StyleAdapter.GetCssStyle(style, width, height, overflow, wordWrap));
 		}
 
 		/// <summary>
@@ -124,17 +116,11 @@ namespace Telerik.Reporting.HtmlRendering
 			{
 				if (style != null)
 				{
-					double paddings;
-					double borderWidth;
-
-					paddings = 0;
-					borderWidth = 0;
-
 					// The style's horizontal padding and border are subtracted so the outer box
 					// keeps the given width. Width 100 with 4.5px padding and 1px borders gives
 					// ceil(5.5)=6, so 94px, clamped at 0.
-					paddings = style.Padding.Left.FPixels + style.Padding.Right.FPixels;
-					borderWidth = style.BorderWidth.Left.FPixels + style.BorderWidth.Right.FPixels;
+					double paddings = style.Padding.Left.FPixels + style.Padding.Right.FPixels;
+					double borderWidth = style.BorderWidth.Left.FPixels + style.BorderWidth.Right.FPixels;
 
 					width -= (int) Math.Ceiling(paddings + borderWidth);
 					if (width < 0)
@@ -151,8 +137,7 @@ namespace Telerik.Reporting.HtmlRendering
 			// Only values from 1 up are written, so the default 0 leaves overflow unset.
 			if (overflow > 0)
 			{
-				string overflowStr = Enum.GetName(typeof(Overflow), overflow);
-				stylebuilder["overflow"] = overflowStr;
+				stylebuilder["overflow"] = Enum.GetName(typeof(Overflow), overflow);
 			}
 
 			switch (wordWrap)
@@ -167,9 +152,7 @@ namespace Telerik.Reporting.HtmlRendering
 
 			// The same style text always maps to the same class, so property order here decides
 			// class reuse.
-			string style1 = stylebuilder.ToString();
-
-			return style1;
+			return stylebuilder.ToString();
 		}
 	}
 }

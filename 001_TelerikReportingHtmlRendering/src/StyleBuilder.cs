@@ -15,9 +15,9 @@ namespace Telerik.Reporting.HtmlRendering
 	internal class StyleBuilder : System.Collections.Specialized.ListDictionary
 	{
 		/// <summary>
-		/// Creates a CSS style dictionary from Resport.Drawing.Style
+		/// Creates a CSS style dictionary from Reporting.Drawing.Style
 		/// </summary>
-		/// <param name="style">Resport.Drawing.Style</param>
+		/// <param name="style">Reporting.Drawing.Style</param>
 		/// <returns>Returns CSS style dictionary</returns>
 		static public StyleBuilder FromStyle(Style style)
 		{			
@@ -56,19 +56,19 @@ namespace Telerik.Reporting.HtmlRendering
 		}
 
 		/// <summary>
-		/// Initializes the CSS style dictionary using Resport.Drawing.Style
+		/// Initializes the CSS style dictionary using Reporting.Drawing.Style
 		/// </summary>
 		/// <param name="style">The style to convert</param>
 		private void Init(Style style)
 		{			
 			// Order matters: a later key such as a per-side border overrides the general "border-"
 			// entry in the CSS.
-			PropertyDescriptorCollection documentProperties = TypeDescriptor.GetProperties(style);
+			PropertyDescriptorCollection styleProperties = TypeDescriptor.GetProperties(style);
 
-			AddCSSProperty(documentProperties["BackgroundColor"], "background-color",  style);
-			AddCSSProperty(documentProperties["Color"], "color", style);
-			AddCSSProperty(documentProperties["VerticalAlign"], "vertical-align", style, style.VerticalAlign.ToString().ToLower());
-			AddCSSProperty(documentProperties["TextAlign"], "text-align", style, style.TextAlign.ToString().ToLower());			
+			AddCSSProperty(styleProperties["BackgroundColor"], "background-color",  style);
+			AddCSSProperty(styleProperties["Color"], "color", style);
+			AddCSSProperty(styleProperties["VerticalAlign"], "vertical-align", style, style.VerticalAlign.ToString().ToLower());
+			AddCSSProperty(styleProperties["TextAlign"], "text-align", style, style.TextAlign.ToString().ToLower());			
 			
 			BuildPaddingStyleString(style.Padding);
 			BuildBorderStyleString(style.BorderStyle, "style");
@@ -128,13 +128,13 @@ namespace Telerik.Reporting.HtmlRendering
 		/// <param name="cssPropertyName">CSS border property</param>
 		private void BuildBorderStyleString(BorderBase borderBase, string cssPropertyName)
 		{
-			PropertyDescriptorCollection bbDescriptorCollection = TypeDescriptor.GetProperties(borderBase);
+			PropertyDescriptorCollection borderDescriptorCollection = TypeDescriptor.GetProperties(borderBase);
 			
-			AddCSSProperty(bbDescriptorCollection["Default"], ("border-" + cssPropertyName), borderBase);	
-			AddCSSProperty(bbDescriptorCollection["Left"], ("border-left-" + cssPropertyName), borderBase);
-			AddCSSProperty(bbDescriptorCollection["Top"], ("border-top-" + cssPropertyName), borderBase);
-			AddCSSProperty(bbDescriptorCollection["Right"], ("border-right-" + cssPropertyName), borderBase);
-			AddCSSProperty(bbDescriptorCollection["Bottom"], ("border-bottom-" + cssPropertyName), borderBase);
+			AddCSSProperty(borderDescriptorCollection["Default"], ("border-" + cssPropertyName), borderBase);	
+			AddCSSProperty(borderDescriptorCollection["Left"], ("border-left-" + cssPropertyName), borderBase);
+			AddCSSProperty(borderDescriptorCollection["Top"], ("border-top-" + cssPropertyName), borderBase);
+			AddCSSProperty(borderDescriptorCollection["Right"], ("border-right-" + cssPropertyName), borderBase);
+			AddCSSProperty(borderDescriptorCollection["Bottom"], ("border-bottom-" + cssPropertyName), borderBase);
 		}
 
 		/// <summary>

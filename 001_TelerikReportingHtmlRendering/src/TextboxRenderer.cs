@@ -11,12 +11,10 @@ namespace Telerik.Reporting.HtmlRendering
 		{
 			// A shrinking box gets only width on the cell, with no height, so the cell can
 			// collapse; the text style then goes on an inner div.
-			string cellClass = textBox.CanShrink ?
+			return textBox.CanShrink ?
 				StyleAdapter.GetCssClass(null, textBox.Width.Pixels, -1, default(Overflow), WordWrap.breakWord, styleManager)
 				:
 				StyleAdapter.GetCssClass(textBox.Style, textBox.Width.Pixels, textBox.Height.Pixels, Overflow.auto, WordWrap.breakWord, styleManager);
-
-			return cellClass;
 		}
 
 		protected override void Render(ReportItemBase item, HtmlRenderingContext context)
