@@ -6,7 +6,7 @@ using Telerik.Reporting.Drawing;
 namespace Telerik.Reporting.ImageRendering
 {
 	/// <summary>
-	/// Graphics adapter interface, wrapes System.Drawing.Graphics class
+	/// Graphics adapter interface, wraps System.Drawing.Graphics class
 	/// </summary>
 	abstract class CanvasBase
 	{
@@ -137,10 +137,10 @@ namespace Telerik.Reporting.ImageRendering
 				{
 					// WordWrap is stored inverted as noWrap, which starts true, so text does not
 					// wrap until WordWrap is set to true.
-					bool ns = !value;
-					if (noWrap != ns)
+					bool newNoWrap = !value;
+					if (noWrap != newNoWrap)
 					{
-						noWrap = ns;
+						noWrap = newNoWrap;
 						SetStringFormatFlags(stringFormat, noWrap, StringFormatFlags.NoWrap);
 					}
 				}			

@@ -13,7 +13,7 @@ namespace Telerik.Reporting.ImageRendering
 	/// <remarks>
 	/// Each Composition instance is a physical page.
 	/// If bodyWidth greater than physical page width, the implementation of the class is
-	/// responsible for creating vertical page sequences (retun n Body phyical pages is this case).
+	/// responsible for creating vertical page sequences (return n Body physical pages in this case).
 	/// The Composition class provides all calculations for rendering, i.e. rendering == Composition - all other composition
 	/// responsibilities relates to stream adapting (meta file, emf, bitmaps or other)
 	/// </remarks>
@@ -47,7 +47,7 @@ namespace Telerik.Reporting.ImageRendering
 		/// Current canvas.
 		/// </summary>
 		/// <remarks>
-		/// Getter is internaly used by CompositionBase methods
+		/// Getter is internally used by CompositionBase methods
 		/// </remarks>
 		protected CanvasBase canvas;
 		/// <summary>
@@ -173,7 +173,7 @@ namespace Telerik.Reporting.ImageRendering
 		/// Translate calculated page co-ordinates to printing co-ordinates
 		/// </summary>
 		/// <remarks>
-		/// Calculate page print offests and use Region.Translate to get physical page layout
+		/// Calculate page print offsets and use Region.Translate to get physical page layout
 		/// </remarks>
 		internal Region RegionToPhysicalPage(Region rgn)
 		{
@@ -207,7 +207,7 @@ namespace Telerik.Reporting.ImageRendering
 		}
 
 		/// <summary>
-		/// a virtual page has been generated, so we can reset the state and reuse compsotion
+		/// a virtual page has been generated, so we can reset the state and reuse the composition
 		/// </summary>
 		internal virtual void Reset()
 		{
@@ -234,7 +234,7 @@ namespace Telerik.Reporting.ImageRendering
 		}
 
 
-		protected void SetGraphicsProperites()
+		protected void SetGraphicsProperties()
 		{
 			this.canvas.Graphics.CompositingMode = CompositingMode.SourceOver;
 			this.canvas.Graphics.PageUnit = GraphicsUnit.Pixel;
@@ -280,7 +280,7 @@ namespace Telerik.Reporting.ImageRendering
 				currentLeft += CurrentWidth;
 			}
 
-			// Printing area is horizontaly divided into three parts - PageHead, Body, PageFooter
+			// Printing area is horizontally divided into three parts - PageHead, Body, PageFooter
 			SetPageHeaderFooterMargins(pageHeaderHeight, pageFooterHeight); 
 
 			// Body section is vertically divided into columns
@@ -327,13 +327,13 @@ namespace Telerik.Reporting.ImageRendering
 			}
 			else
 			{
-				float cw = GetColumnWidth();
+				float columnWidth = GetColumnWidth();
 				// Column left = index * (width + spacing) + MarginLeft. With ClientWidth 620, 2
 				// columns and spacing 20, column 1 starts at 320 + MarginLeft.
-				float horizontalPrintingOffset = cw * currentColumnIndex + context.ColumnSpacing* currentColumnIndex + context.MarginLeft;
+				float horizontalPrintingOffset = columnWidth * currentColumnIndex + context.ColumnSpacing* currentColumnIndex + context.MarginLeft;
 				RectangleF area = new RectangleF( horizontalPrintingOffset,
 											context.MarginTop + headerHeight,
-											cw,
+											columnWidth,
 											context.ClientHeight - pageHeaderHeight - pageFooterHeight);
 				// The clip is one unit wider and taller than the column, so drawing up to one unit
 				// past the right and bottom edges still shows.
@@ -392,7 +392,7 @@ namespace Telerik.Reporting.ImageRendering
 
 
 		/// <summary>
-		/// Checks wether a page area (carrired out by Measurement) overlaps the Current visible area
+		/// Checks whether a page area (carried by Measurement) overlaps the Current visible area
 		/// </summary>
 		/// <remarks>
 		/// Measurement.VerticalPosition provides Placement (area relative to the Current area)

@@ -87,7 +87,7 @@ namespace Telerik.Reporting.ImageRendering
 
 			// Graphics properties are applied after the page surface exists, since each page gets
 			// a new Graphics object.
-			this.SetGraphicsProperites();
+			this.SetGraphicsProperties();
 
             this.canvas.Graphics.Clear(Color.White);
 
@@ -312,9 +312,9 @@ namespace Telerik.Reporting.ImageRendering
 			}
 		}
 
-		private void SavePageToStream(ImageFormat format, string extention, string mimeType)
+		private void SavePageToStream(ImageFormat format, string extension, string mimeType)
 		{
-			this.outputStream = this.createStreamCallback(this.GetStreamName(), extention, null, mimeType);
+			this.outputStream = this.createStreamCallback(this.GetStreamName(), extension, null, mimeType);
 			
 			if ( ! ( null == this.bitmapFirstPage ) )
 			{

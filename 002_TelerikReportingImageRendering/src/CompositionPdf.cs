@@ -70,7 +70,7 @@ namespace Telerik.Reporting.ImageRendering
             }
 
             this.canvas.Graphics = this.bitsGraphics;
-            this.SetGraphicsProperites();
+            this.SetGraphicsProperties();
 
             this.canvas.Graphics.Clear(Color.White);
         }

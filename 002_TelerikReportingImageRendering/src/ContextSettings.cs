@@ -137,10 +137,7 @@ namespace Telerik.Reporting.ImageRendering
                 // size change does not reset them.
                 if (this.metafileBounds.IsEmpty)
                 {
-                    float W = this.PageWidth;
-                    float H = this.PageHeight;
-
-                    this.metafileBounds = new RectangleF(0, 0, W, H);
+                    this.metafileBounds = new RectangleF(0, 0, this.PageWidth, this.PageHeight);
                 }
 
 				return this.metafileBounds; 

@@ -13,8 +13,7 @@ namespace Telerik.Reporting.ImageRendering
 		public PictureBox( ReportItemBase source, RenderingItem parent, CompositionBase composition )
             : base( source, parent, composition )
 		{
-			// The source PictureBox bounds are converted to RectangleF.
-			Measurements.Bounds = (System.Drawing.RectangleF)((Telerik.Reporting.ReportItem)SourcePictureBox).Bounds;
+			Measurements.Bounds = SourcePictureBox.Bounds;
 		}
 
 		protected override void CalculateItemMeasurement( CompositionBase.Orientation orientation )
@@ -44,8 +43,6 @@ namespace Telerik.Reporting.ImageRendering
 
 			if( null != SourcePictureBox.ImageData )
 				composition.Canvas.DrawImage( SourcePictureBox.ImageData, Measurements.ClientRectangle, SourcePictureBox.Sizing );
-
-			return;
 		}
 	}
 }

@@ -249,15 +249,15 @@ namespace Telerik.Reporting.ImageRendering
 		 
 		protected virtual void RenderBackground(Measurement parentClipBorder)
 		{
-            RectangleF prc = this.Measurements.Bounds;
+            RectangleF bounds = this.Measurements.Bounds;
 
             //get properties
             Style style = this.source.Style;
 
             //backgroundcolor
-            using (Brush brush = new SolidBrush(this.source.Style.BackgroundColor))
+            using (Brush brush = new SolidBrush(style.BackgroundColor))
             {
-                this.composition.Canvas.FillRectangle(brush, prc);
+                this.composition.Canvas.FillRectangle(brush, bounds);
             }
 
             //borders

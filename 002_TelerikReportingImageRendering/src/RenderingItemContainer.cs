@@ -166,7 +166,7 @@ namespace Telerik.Reporting.ImageRendering
                     // loop.
                     minimumCoordinate = float.MaxValue;
                     distance = 0.0f;
-                    RenderingItem renderingItemTemp = null;
+                    RenderingItem child = null;
                     float childMinimumCoordinate = 0.0f;
                     float childDistance = 0.0f;
                     float minimumFirstRowCoordinate = float.MaxValue;
@@ -179,31 +179,31 @@ namespace Telerik.Reporting.ImageRendering
                         // are placed first.
                         if (CompositionBase.Orientation.Horizontal == orientation && null != renderingItemIndexesLeftToRight)
                         {
-                            renderingItemTemp = items[renderingItemIndexesLeftToRight[ii]];
+                            child = items[renderingItemIndexesLeftToRight[ii]];
                         }
                         else
                         {
-                            renderingItemTemp = items[ii]; 
+                            child = items[ii]; 
                         }
                         // Children above the page are not recalculated horizontally, but their
                         // span still counts. Without this, the first row on a continuing vertical
                         // page would have no width.
                         if (CompositionBase.Orientation.Horizontal == orientation &&
-                            Measurement.Placement.Above == renderingItemTemp.Measurements.VerticalPosition(composition))
+                            Measurement.Placement.Above == child.Measurements.VerticalPosition(composition))
                         {
-                            RenderingItem.AdjustBounds(renderingItemTemp.Measurements.Left,
-                                renderingItemTemp.Measurements.Width, ref minimumFirstRowCoordinate,
+                            RenderingItem.AdjustBounds(child.Measurements.Left,
+                                child.Measurements.Width, ref minimumFirstRowCoordinate,
                                 ref maximumFirstRowDistance);
                         }
                         else
                         {
                             // forward the call
-                            renderingItemTemp.CalculatePage(orientation, out childMinimumCoordinate, out childDistance);
+                            child.CalculatePage(orientation, out childMinimumCoordinate, out childDistance);
                             RenderingItem.AdjustBounds(childMinimumCoordinate, childDistance, ref minimumCoordinate,
                                 ref distance);
 
                             // propagate child's property
-                            if (renderingItemTemp.Measurements.HasForcedPageBreak)
+                            if (child.Measurements.HasForcedPageBreak)
                                 Measurements.HasForcedPageBreak = true;
                         }
                     }
@@ -377,7 +377,7 @@ namespace Telerik.Reporting.ImageRendering
             Measurement measurementTop = null;
             Measurement measurementBottom = null;
             float boundaryBottom = -1;
-            float top = 0;
+            float topItemBottom = 0;
 
             for (int indexTop = 0; indexTop < items.Count; ++indexTop)
             {
@@ -385,10 +385,10 @@ namespace Telerik.Reporting.ImageRendering
                 measurementTop = renderingItemTop.Measurements;
 
                 // Bottom is computed each time it is read, so it is cached for the inner loop.
-                top = measurementTop.Bottom; // increase performance - calculate once
+                topItemBottom = measurementTop.Bottom; // increase performance - calculate once
                 boundaryBottom = -1;
 
-                // do a second loop from the outherloop ["indexTop"] to indexBottom+1
+                // do a second loop from the outer loop ["indexTop"] to indexBottom+1
                 for (int indexBottom = indexTop + 1; indexBottom < items.Count; ++indexBottom)
                 {
                     renderingItemBottom = items[indexBottom];
@@ -404,14 +404,14 @@ namespace Telerik.Reporting.ImageRendering
 
                     // only add items that start a little bit below the beginning of the other(bool.Top)
                     // only respect items that have 'something' to print. ie newLine is in the middle
-                    if (  top <= measurementBottom.Top &&
+                    if (  topItemBottom <= measurementBottom.Top &&
                           ((renderingItemTop is DummyRenderingItem) || (measurementTop.Height > 0.0F)))
                     {
                         if (null == renderingItemBottom.RenderingItemsAbove)
                         {
                             renderingItemBottom.RenderingItemsAbove = new RenderingItemCollection();
                         }
-                        // adds items to the dependencyCollection while ajesting the boundaryBottom
+                        // adds items to the dependencyCollection while adjusting the boundaryBottom
                         renderingItemBottom.RenderingItemsAbove.Add(renderingItemTop);
                         if (boundaryBottom < 0 || boundaryBottom > measurementBottom.Bottom)
                         {
@@ -432,18 +432,18 @@ namespace Telerik.Reporting.ImageRendering
             RenderingItem renderingItemRight = null;
             Measurement measurementLeft = null;
             Measurement measurementRight = null;
-            float boundaryRight = 0;
-            float left = -1;
+            float leftItemRight = 0;
+            float boundaryRight = -1;
 
             for (int indexLeft = 0; indexLeft < items.Count; ++indexLeft)
             {
                 renderingItemLeft = items[renderingItemIndexesLeftToRight[indexLeft]];
                 measurementLeft = renderingItemLeft.Measurements;
 
-                boundaryRight = measurementLeft.Right; // increase performance - calculate once
-                left = -1;
+                leftItemRight = measurementLeft.Right; // increase performance - calculate once
+                boundaryRight = -1;
 
-                // do a second loop from the outherloop ["indexLeft"] to indexRight+1
+                // do a second loop from the outer loop ["indexLeft"] to indexRight+1
                 for (int indexRight = indexLeft + 1; indexRight < items.Count; ++indexRight)
                 {
                     renderingItemRight = items[renderingItemIndexesLeftToRight[indexRight]];
@@ -451,13 +451,13 @@ namespace Telerik.Reporting.ImageRendering
 
                     // Unlike the vertical pass, this uses a strict comparison, so an item starting
                     // exactly at the boundary is still linked.
-                    if (left >= 0 && left < measurementRight.Left)
+                    if (boundaryRight >= 0 && boundaryRight < measurementRight.Left)
                     {
                         break;
                     }
                     // only add items that start a little bit to the right of the beginning of the other(bool.Left)
                     // only respect items that have 'something' to print. ie newLine is in the middle
-                    if (boundaryRight <= measurementRight.Left && measurementLeft.Width > 0)
+                    if (leftItemRight <= measurementRight.Left && measurementLeft.Width > 0)
                     {
                         if (null == renderingItemRight.RenderingItemsLeft)
                         {
@@ -465,9 +465,9 @@ namespace Telerik.Reporting.ImageRendering
                         }
                         // adds items to the dependencyCollection while adjusting the left boundary
                         renderingItemRight.RenderingItemsLeft.Add(renderingItemLeft);
-                        if (left < 0 || left > measurementRight.Right)
+                        if (boundaryRight < 0 || boundaryRight > measurementRight.Right)
                         {
-                            left = measurementRight.Right;
+                            boundaryRight = measurementRight.Right;
                         }
                     }
                 }

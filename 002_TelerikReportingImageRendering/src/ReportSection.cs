@@ -3,7 +3,7 @@ namespace Telerik.Reporting.ImageRendering
 	internal class ReportSection : RenderingSection
 	{
 		/// <summary>
-		/// Determines is the report section should be kept entirely on one page
+		/// Determines if the report section should be kept entirely on one page
 		/// </summary>
         protected override bool ShouldKeepTogether
 		{

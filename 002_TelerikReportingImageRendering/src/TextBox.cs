@@ -17,8 +17,8 @@ namespace Telerik.Reporting.ImageRendering
         internal TextBox(ReportItemBase source, RenderingItem parent, CompositionBase composition)
             : base(source, parent, composition)
         {
-            Measurements.Bounds = (RectangleF)SourceTextBox.Bounds;
-            font = this.composition.Canvas.CreateFont(((ReportItemBase)SourceTextBox).Style);
+            Measurements.Bounds = SourceTextBox.Bounds;
+            font = this.composition.Canvas.CreateFont(SourceTextBox.Style);
             
             font.WordWrap = SourceTextBox.WordWrap;
         }

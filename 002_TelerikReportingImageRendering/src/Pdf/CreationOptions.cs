@@ -6,7 +6,7 @@ namespace Telerik.Reporting.ImageRendering.Pdf
     internal enum CreationOptions
     {
         /// <summary>
-        /// The object is createad as part of the document, that means it is added to the PDF document's
+        /// The object is created as part of the document, that means it is added to the PDF document's
         /// internal object table. PDF objects must not use some feature twice, e.g. two different pages
         /// cannot use the same PdfPage object.
         /// </summary>

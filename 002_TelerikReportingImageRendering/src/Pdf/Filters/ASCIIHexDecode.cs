@@ -51,27 +51,27 @@ namespace Telerik.Reporting.ImageRendering.Pdf.Filters
 				// Grows the buffer by one '0' digit so the pairwise loop below never reads past the
 				// end and the last digit stays the high nibble.
 				count++;
-				byte[] data2 = data;
+				byte[] unpadded = data;
 				data = new byte[count];
-				data2.CopyTo(data, 0);
+				unpadded.CopyTo(data, 0);
 				data[count - 1] = (byte)'0';
 			}
 
 			// Two digits make one byte, so 7 digits padded to 8 give 4 bytes.
 			count >>= 1;
 
-			byte[] pRetValue = new byte[count];
+			byte[] result = new byte[count];
 
 			for (int i = 0, input = 0; i < count; i++)
 			{
 				byte input1 = (byte)char.ToUpperInvariant((char)data[input++]);
 				byte input2 = (byte)char.ToUpperInvariant((char)data[input++]);
 
-				pRetValue[i] = (byte)((input1 > '9' ? input1 - '7' : input1 - '0') * 0x10 +
+				result[i] = (byte)((input1 > '9' ? input1 - '7' : input1 - '0') * 0x10 +
 									  (input2 > '9' ? input2 - '7' : input2 - '0'));
 			}
 
-			return pRetValue;
+			return result;
 		}
 	}
 }

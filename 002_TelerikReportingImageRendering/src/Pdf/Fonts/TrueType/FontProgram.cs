@@ -38,9 +38,8 @@ namespace Telerik.Reporting.ImageRendering.Pdf.Fonts.TrueType
 			// Table 0 and offset 0 ask for the whole font file; a null buffer makes the call
 			// return only its size.
 			int size = NativeMethods.GetFontData(hdc, 0x00, 0x00, null, 0);
-			int err = Marshal.GetLastWin32Error(); err.GetType();
 			bytes = new byte[size];
-			int res = NativeMethods.GetFontData(hdc, 0x00, 0x00, bytes, bytes.Length);
+			NativeMethods.GetFontData(hdc, 0x00, 0x00, bytes, bytes.Length);
 			// Restores the previously selected font before the DC is released.
 			NativeMethods.SelectObject(hdc, hFontOld);
 			NativeMethods.ReleaseDC(IntPtr.Zero, hdc);
@@ -160,7 +159,7 @@ namespace Telerik.Reporting.ImageRendering.Pdf.Fonts.TrueType
 		{
 			for (int i = 0; i < this.directoryEntries.Length; i++)
 			{
-				if ((string)this.directoryEntries[i].tag == tag)
+				if (this.directoryEntries[i].tag == tag)
 				{
 					return this.Seek(this.directoryEntries[i].offset);
 				}
@@ -263,26 +262,26 @@ namespace Telerik.Reporting.ImageRendering.Pdf.Fonts.TrueType
 		/// </summary>
 		public string ReadString(int size)
 		{
-			char[] local	= new char[size];
+			char[] chars	= new char[size];
 
 			for (int i = 0; i < size; i++)
 			{
-				local[i] = (char)this.bytes[this.pos++];
+				chars[i] = (char)this.bytes[this.pos++];
 			}
 
-			return new string(local);
+			return new string(chars);
 		}
 
 		public byte[] ReadBytes(int size)
 		{
-			byte[] local	= new byte[size];
+			byte[] result	= new byte[size];
 
 			for (int i = 0; i < size; i++)
 			{
-				local[i] = this.bytes[this.pos++];
+				result[i] = this.bytes[this.pos++];
 			}
 
-			return local;
+			return result;
 		}
 
 		public String ReadTag()
