@@ -238,7 +238,7 @@ namespace Telerik.Reporting.Data
                 }
                 else
                 {
-                    // just set the column to the first reported value
+                    // copy the value; every row of the group overwrites it, so the last one stays
                     destRow[columnAlias] = sourceRow[columnName];
                 }
             }

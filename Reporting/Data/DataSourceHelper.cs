@@ -30,11 +30,11 @@ namespace Telerik.Reporting.Data
             }
 
             //Finally, we deal with special objects 
-            IListSource ls = dataSource as IListSource;
-            if (null != ls)
+            IListSource listSource = dataSource as IListSource;
+            if (null != listSource)
             {
-                IList list = ls.GetList();
-                if (!ls.ContainsListCollection)
+                IList list = listSource.GetList();
+                if (!listSource.ContainsListCollection)
                 {
                     //List sources that do not expose list collections
                     return list;
@@ -90,9 +90,9 @@ namespace Telerik.Reporting.Data
         {
             if (dataSource is IDataAdapter)
             {
-                DataSet ds = new DataSet();
-                ((IDataAdapter)dataSource).Fill(ds);
-                return ds;
+                DataSet dataSet = new DataSet();
+                ((IDataAdapter)dataSource).Fill(dataSet);
+                return dataSet;
             }
 
             return dataSource;
