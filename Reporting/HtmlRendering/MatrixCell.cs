@@ -232,7 +232,7 @@ namespace Telerik.Reporting.HtmlRendering
 		/// </summary>
 		public MatrixCell[] FindItems(Type type)
 		{
-			System.Collections.ArrayList foundReportItems = new System.Collections.ArrayList();
+			System.Collections.ArrayList foundCells = new System.Collections.ArrayList();
 
 			MatrixCell result = null;
 			for (int i = 0; i < this.Count; i++)
@@ -241,11 +241,11 @@ namespace Telerik.Reporting.HtmlRendering
 
 				Type foundType = result.GetType();
 				if (foundType == type || foundType.IsSubclassOf(type))
-					foundReportItems.Add(result);
+					foundCells.Add(result);
 			}
 
-			MatrixCell[] matrixCells = new MatrixCell[foundReportItems.Count];
-			foundReportItems.CopyTo(matrixCells);
+			MatrixCell[] matrixCells = new MatrixCell[foundCells.Count];
+			foundCells.CopyTo(matrixCells);
 
 			return matrixCells;
 		}

@@ -108,7 +108,7 @@ namespace Telerik.Reporting.HtmlRendering
 		/// </summary>
 		public MatrixRow[] FindItems(Type type)
 		{
-			System.Collections.ArrayList foundReportItems = new System.Collections.ArrayList();
+			System.Collections.ArrayList foundRows = new System.Collections.ArrayList();
 
 			MatrixRow result = null;
 			for (int i = 0; i < this.Count; i++)
@@ -117,11 +117,11 @@ namespace Telerik.Reporting.HtmlRendering
 
 				Type foundType = result.GetType();
 				if (foundType == type || foundType.IsSubclassOf(type))
-					foundReportItems.Add(result);
+					foundRows.Add(result);
 			}
 
-			MatrixRow[] matrixRows = new MatrixRow[foundReportItems.Count];
-			foundReportItems.CopyTo(matrixRows);
+			MatrixRow[] matrixRows = new MatrixRow[foundRows.Count];
+			foundRows.CopyTo(matrixRows);
 
 			return matrixRows;
 		}
