@@ -162,10 +162,8 @@ namespace Telerik.Reporting.ImageRendering
 			// parameters that SaveTiffPage set up on the first save.
 			if ( this.context.OutputFormat == FormatEncoding.TIFF && this.bitmapFirstPage != null )
 			{
-				EncoderParameter encoderParam1 = 
+				encoderParameters.Param[0] = 
                             new EncoderParameter(System.Drawing.Imaging.Encoder.SaveFlag, (long)EncoderValue.Flush);
-				
-				encoderParameters.Param[0] = encoderParam1;
             
 				this.bitmapFirstPage.SaveAdd(encoderParameters);
 			}
@@ -179,7 +177,7 @@ namespace Telerik.Reporting.ImageRendering
 		{
 			// For single-image formats only one bitmap is kept, so the previous page is released
 			// before the next one is allocated.
-			if ( ! ( null == this.bitmapFirstPage ) )
+			if ( null != this.bitmapFirstPage )
 			{
 				this.bitmapFirstPage.Dispose();
 			}
@@ -278,7 +276,7 @@ namespace Telerik.Reporting.ImageRendering
 
 				Stream stream = this.createStreamCallback(streamName, "tif", null, "image/tiff");
 
-				if ( ! ( null == this.bitmapFirstPage ) )
+				if ( null != this.bitmapFirstPage )
 				{
 					this.encoderParameters = new EncoderParameters(2);
             
@@ -316,7 +314,7 @@ namespace Telerik.Reporting.ImageRendering
 		{
 			this.outputStream = this.createStreamCallback(this.GetStreamName(), extension, null, mimeType);
 			
-			if ( ! ( null == this.bitmapFirstPage ) )
+			if ( null != this.bitmapFirstPage )
 			{
 				this.bitmapFirstPage.Save(this.outputStream, format);
 			}

@@ -79,7 +79,7 @@ namespace Telerik.Reporting.ImageRendering
 		{
 			base.Reset();
 
-            if (! (null == this.pdfDocument))
+            if (null != this.pdfDocument)
             {
             }
 		}

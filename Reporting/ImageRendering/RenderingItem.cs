@@ -350,7 +350,7 @@ namespace Telerik.Reporting.ImageRendering
 		protected virtual bool ShouldRenderToPage(Measurement parentClipBorder)
 		{
 			// Heights at or below about 0.001 px count as empty and are skipped.
-			return ( null != this.source ) && (this.source.Visible == true) 
+			return ( null != this.source ) && this.source.Visible 
 				   && this.composition.HitsCurrentPage(this.measurements)
 				   && this.measurements.Height > 0.0009;
 		}
