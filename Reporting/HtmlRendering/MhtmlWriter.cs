@@ -57,7 +57,7 @@ namespace Telerik.Reporting.HtmlRendering
 			if (!string.IsNullOrEmpty(value))
 			{
 				this.writer.WriteLine(";");
-				this.writer.Write("\t" + string.Format("{0}=\"{1}\"", param, value));
+				this.writer.Write(string.Format("\t{0}=\"{1}\"", param, value));
 				if (isLastParam)
 				{
 					this.writer.WriteLine(string.Empty);
@@ -80,8 +80,8 @@ namespace Telerik.Reporting.HtmlRendering
 			this.writer.WriteLine("Date: " + DateTime.Now.ToString("ddd, dd MMM yyyy HH:mm:ss zzz"));
 			this.writer.WriteLine("MIME-Version: 1.0");
 			this.writer.WriteLine("Content-Type: multipart/related;");
-			this.writer.WriteLine("\t" + "type=\"text/html\";");
-			this.writer.WriteLine("\t" + "Boundary=\"" + mHtmlBoundary + "\"");
+			this.writer.WriteLine("\ttype=\"text/html\";");
+			this.writer.WriteLine("\tBoundary=\"" + mHtmlBoundary + "\"");
 			this.writer.WriteLine("X-MimeOLE: Produced by " + string.Format("{0} {1}", "telerik report engine", Assembly.GetExecutingAssembly().GetName().Version.ToString()));
 			this.writer.WriteLine(string.Empty);
 			this.writer.WriteLine("This is a multi-part message in MIME format.");
